@@ -75,7 +75,7 @@ Public Class RewardSpecial
 
         ErrorMessage.InnerHtml = ""
         Try
-            SetTextInLabel()
+            If Not Page.IsPostBack Then SetTextInLabel()
             If Request.QueryString("rewardid") IsNot Nothing Then
                 _rewardId = CInt(Request.QueryString("rewardid"))
             End If
@@ -247,7 +247,7 @@ Public Class RewardSpecial
         Try
             objDB.sqlExecute(sql, objCnn)
 
-            sql = "Update RewardPointSetting Set UpdateDate = " & pRoMiSeUtil.pRoMiSeUtil.FormatDateTimeForMySQL(POSDBSQLFront.POSUtilSQL.GetServerCurrentDateTime(objDB, objCnn)) & " Where RewardID = " & rewardId
+            sql = "Update RewardPointSetting Set UpdateDate = " & pRoMiSeUtil.pRoMiSeUtil.FormatDateTimeForMySQL(POSDBSQLFront.POSUtilSQL.GetServerCurrentDateTime(objDB, objCnn)) & " Where RewardSettingID = " & rewardId
             objDB.sqlExecute(sql, objCnn)
             Return maxSpecialSettingID
         Catch ex As Exception
@@ -265,7 +265,7 @@ Public Class RewardSpecial
         Try
             objDB.sqlExecute(sql, objCnn)
 
-            sql = "Update RewardPointSetting Set UpdateDate = " & pRoMiSeUtil.pRoMiSeUtil.FormatDateTimeForMySQL(POSDBSQLFront.POSUtilSQL.GetServerCurrentDateTime(objDB, objCnn)) & " Where RewardID = " & rewardId
+            sql = "Update RewardPointSetting Set UpdateDate = " & pRoMiSeUtil.pRoMiSeUtil.FormatDateTimeForMySQL(POSDBSQLFront.POSUtilSQL.GetServerCurrentDateTime(objDB, objCnn)) & " Where RewardSettingID = " & rewardId
             Return objDB.sqlExecute(sql, objCnn)
 
         Catch ex As Exception

@@ -1,4 +1,3 @@
-Imports System.Data
 Imports System.Net
 Imports System.Net.Http
 Imports AngleSharp
