@@ -33,6 +33,7 @@ Partial Class RedeemApplyToShop
             End If
 
             If Not Page.IsPostBack Then
+                SetTextInLabel()
                 ShowShopData()
             End If
         Catch ex As Exception

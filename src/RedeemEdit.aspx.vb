@@ -274,7 +274,7 @@ Partial Public Class RedeemEdit
 
     Public Function CreateRedeempointsetting(ByVal redeemName As String, ByVal startDate As String, _
                                                 ByVal endDate As String, ByVal activate As Integer, _
-                                                ByVal redeemPoint As Integer, ByVal perPaymentAmount As Decimal, _
+                                                ByVal redeemPoint As Integer, ByVal perPaymentAmount As Decimal, ByVal couponId As Integer, _
                                                 ByVal redeemTypeId As Integer, ByVal description As String, ByVal inputBy As Integer) As Integer
         Dim dtRedeeSetting As New DataTable
         Dim redeemId As Integer
@@ -300,15 +300,16 @@ Partial Public Class RedeemEdit
         ' startDate and endDate arrive as ready SQL literals, with endDate possibly the word NULL,
         ' so they are concatenated without quotes.
         strSQL = "INSERT INTO redeempointsetting(redeemid,redeemtypeid,redeemname,RedeemFromDate,RedeemToDate," & vbCrLf & _
-               "redeempoint,PerPaymentAmount,activated,Description,UpdateBy,UpdateDate)" & _
+               "redeempoint,PerPaymentAmount,activated,Description,UpdateBy,UpdateDate,CouponVoucherTypeID)" & _
                "VALUES(" & redeemId & "," & redeemTypeId & ",@RedeemName," & startDate & "," & endDate & "," & _
-                     redeemPoint & "," & perPaymentAmount & "," & activate & ",@Description," & inputBy & "," & CLRUtility.Utilitys.FormatDateTime(Now) & ")"
+                     redeemPoint & "," & perPaymentAmount & "," & activate & ",@Description," & inputBy & "," & CLRUtility.Utilitys.FormatDateTime(Now) & ",@CouponId)"
 
         Dim cmdInsert As New MySqlCommand(strSQL, objCnn)
         ' Apostrophes are removed from name and description before storing, so "Tom's" is stored
         ' as "Toms". The update does the same.
         cmdInsert.Parameters.AddWithValue("@RedeemName", redeemName.Replace("'", ""))
         cmdInsert.Parameters.AddWithValue("@Description", description.Replace("'", ""))
+        cmdInsert.Parameters.AddWithValue("@CouponId", couponId)
         cmdInsert.ExecuteNonQuery()
 
         Return redeemId
@@ -421,7 +422,7 @@ Partial Public Class RedeemEdit
             End Select
 
             If redeemID = 0 Then
-                redeemID = CreateRedeempointsetting(txtRewardName.Text, strStartDate, strEndDate, CInt(rdoActivate.SelectedValue), Convert.ToInt32(point), price, _
+                redeemID = CreateRedeempointsetting(txtRewardName.Text, strStartDate, strEndDate, CInt(rdoActivate.SelectedValue), Convert.ToInt32(point), price, couponId, _
                                                     CInt(ddlRedeemType.SelectedValue), txtRemark.Text, staffId)
             Else
 

@@ -61,3 +61,10 @@ Public Class RewardAddProductsTests
         Assert.Equal("Delete the selected excluded products", page.Text("LbtnDeleteProd"))
     End Sub
 End Class
+
+Public Class RedeemAddProductsTests
+    Inherits AddProductsTests
+
+    Protected Overrides ReadOnly Property PagePath As String = "Redeem/RedeemAddProducts.aspx?RedeemId=5"
+    Protected Overrides ReadOnly Property ProductsOfSetting As String = "SELECT ProductID FROM redeempointproduct WHERE RedeemID=5 ORDER BY 1"
+End Class
