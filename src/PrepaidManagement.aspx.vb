@@ -38,6 +38,7 @@ Public Class PrepaidManagement
             End If
             dtLangData = GetLanguageDataTable(Request.PhysicalApplicationPath, "RewardPrepaidLang.xml", pageID, -1)
             If Page.IsPostBack = False Then
+                SetTextInLabel()
                 If Not Request.QueryString("op") Is Nothing Then
                     Dim operationType As Integer = CInt(Request.QueryString("op"))
                     Dim productPrepaidID As Integer = CInt(Request.QueryString("ProductPrepaidID"))
