@@ -105,15 +105,7 @@ Public Class RedeemTests
         Dim page = Browser.Open("Redeem/RedeemApplyToShop.aspx?op=0&RedeemId=5")
         Assert.Equal("Shops taking part", page.Text("lblHeader"))
         Assert.Equal({"Save", "Done"}, page.QuerySelectorAll("input[type=submit]").Select(Function(b) b.GetAttribute("value")))
-        page.Fill("selList", "1", "2")
-        page = Browser.Click(page, "btnUpdate")
-        Assert.Equal("1,2", Db.Column("SELECT ShopID FROM redeempointshoplink WHERE RedeemID=5 ORDER BY 1"))
-        Assert.Equal({"1", "2"}, page.Ticked("selList"))
-        Assert.True(CDate(Db.Scalar("SELECT UpdateDate FROM redeempointsetting")).Year > 2020)
-
-        page.Fill("selList", "3")
-        Browser.Click(page, "btnUpdate")
-        Assert.Equal("3", Db.Column("SELECT ShopID FROM redeempointshoplink WHERE RedeemID=5"))
-        Assert.Equal({"3"}, Browser.Open("Redeem/RedeemApplyToShop.aspx?op=0&RedeemId=5").Ticked("selList"))
+        TickSaveAndReplace("Redeem/RedeemApplyToShop.aspx?op=0&RedeemId=5", "SELECT ShopID FROM redeempointshoplink WHERE RedeemID=5 ORDER BY 1",
+                           "SELECT UpdateDate FROM redeempointsetting")
     End Sub
 End Class

@@ -8,32 +8,19 @@ Public Class RewardApplyTests
         Db.Exec("INSERT INTO rewardpointsetting(RewardSettingID,RewardName,UpdateDate) VALUES (5,'Gold','2020-01-01')")
     End Sub
 
-    Private Sub TickSaveAndReplace(path As String, linkTable As String, idColumn As String)
-        Dim page = Browser.Open(path)
-        page.Fill("selList", "1", "2")
-        page = Browser.Click(page, "btnUpdate")
-        Assert.Equal("1,2", Db.Column($"SELECT {idColumn} FROM {linkTable} WHERE RewardSettingID=5 ORDER BY 1"))
-        Assert.Equal({"1", "2"}, page.Ticked("selList"))
-        Assert.Equal("Data updated", page.Text("lbResponseText"))
-        Assert.True(CDate(Db.Scalar("SELECT UpdateDate FROM rewardpointsetting")).Year > 2020)
-
-        page.Fill("selList", "3")
-        page = Browser.Click(page, "btnUpdate")
-        Assert.Equal("3", Db.Column($"SELECT {idColumn} FROM {linkTable} WHERE RewardSettingID=5"))
-        Assert.Equal({"3"}, Browser.Open(path).Ticked("selList"))
-    End Sub
+    Private Const Stamp = "SELECT UpdateDate FROM rewardpointsetting"
 
     <Fact>
     Public Sub SavesTheTickedMemberGroups()
         Db.Exec("INSERT INTO membergroup VALUES (1,'Silver',0),(2,'Gold',0),(3,'Staff',0),(4,'Gone',1)")
         Assert.DoesNotContain("Gone", Browser.Open("Reward/RewardApplyMember.aspx?op=0&rewardid=5").ListText())
-        TickSaveAndReplace("Reward/RewardApplyMember.aspx?op=0&rewardid=5", "rewardpointmembergroupsetting", "MemberGroupID")
+        TickSaveAndReplace("Reward/RewardApplyMember.aspx?op=0&rewardid=5", "SELECT MemberGroupID FROM rewardpointmembergroupsetting WHERE RewardSettingID=5 ORDER BY 1", Stamp)
     End Sub
 
     <Fact>
     Public Sub SavesTheTickedShops()
         Db.Exec("INSERT INTO productlevel(ProductLevelID,ProductLevelCode,ProductLevelName) VALUES (1,'S1','North'),(2,'S2','South'),(3,'S3','East')")
         Assert.Contains("S2 : South", Browser.Open("Reward/RewardApplyToShop.aspx?op=0&rewardid=5").ListText())
-        TickSaveAndReplace("Reward/RewardApplyToShop.aspx?op=0&rewardid=5", "rewardpointshoplink", "ShopID")
+        TickSaveAndReplace("Reward/RewardApplyToShop.aspx?op=0&rewardid=5", "SELECT ShopID FROM rewardpointshoplink WHERE RewardSettingID=5 ORDER BY 1", Stamp)
     End Sub
 End Class

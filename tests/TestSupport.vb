@@ -36,7 +36,7 @@ Public Class Browser
     End Function
 
     Public Function FollowLink(page As IDocument, hrefPart As String) As IDocument
-        Dim link = page.QuerySelectorAll("a").FirstOrDefault(Function(a) If(a.GetAttribute("href"), "").Contains(hrefPart))
+        Dim link = page.FindLink(hrefPart)
         Assert.True(link IsNot Nothing, "no link to " & hrefPart)
         Return Open(CType(link, IHtmlAnchorElement).Href)
     End Function
@@ -70,8 +70,13 @@ Public Module PageFields
     End Function
 
     <System.Runtime.CompilerServices.Extension>
+    Public Function FindLink(page As IDocument, hrefPart As String) As IElement
+        Return page.QuerySelectorAll("a").FirstOrDefault(Function(a) If(a.GetAttribute("href"), "").Contains(hrefPart))
+    End Function
+
+    <System.Runtime.CompilerServices.Extension>
     Public Function HasLink(page As IDocument, hrefPart As String) As Boolean
-        Return page.QuerySelectorAll("a").Any(Function(a) If(a.GetAttribute("href"), "").Contains(hrefPart))
+        Return page.FindLink(hrefPart) IsNot Nothing
     End Function
 
     ' Sets a text box, a select, or ticks the boxes and radio buttons of that name with these values.
@@ -159,6 +164,23 @@ Public MustInherit Class PageTest
 
     Protected Sub New()
         Db.Reset()
+    End Sub
+
+    ' Ticks boxes 1 and 2 and saves, then box 3: the links that linksSql reads are replaced each
+    ' time, the page shows the saved boxes ticked, and the setting's UpdateDate is stamped.
+    Protected Sub TickSaveAndReplace(path As String, linksSql As String, updateDateSql As String)
+        Dim page = Browser.Open(path)
+        page.Fill("selList", "1", "2")
+        page = Browser.Click(page, "btnUpdate")
+        Assert.Equal("1,2", Db.Column(linksSql))
+        Assert.Equal({"1", "2"}, page.Ticked("selList"))
+        Assert.Equal("Data updated", page.Text("lbResponseText"))
+        Assert.True(CDate(Db.Scalar(updateDateSql)).Year > 2020)
+
+        page.Fill("selList", "3")
+        Browser.Click(page, "btnUpdate")
+        Assert.Equal("3", Db.Column(linksSql))
+        Assert.Equal({"3"}, Browser.Open(path).Ticked("selList"))
     End Sub
 
     ' Two shops (11 and 12), each with a product group of two departments holding products;
