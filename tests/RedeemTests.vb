@@ -51,7 +51,7 @@ Public Class RedeemTests
 
         page = OpenNewForm("Coffee", "2")
         Assert.Equal("", page.GetElementById("RowCoupon").GetAttribute("style"))
-        Assert.Equal({"Free coffee"}, page.QuerySelectorAll("#ddlCouponVoucher option").Select(Function(o) o.TextContent))
+        Assert.Equal({"", "Free coffee"}, page.QuerySelectorAll("#ddlCouponVoucher option").Select(Function(o) o.TextContent))
         page.Fill("ddlCouponVoucher", "8")
         Browser.Click(page, "btnSave")
 
@@ -94,6 +94,9 @@ Public Class RedeemTests
         page = OpenNewForm("Bad amount", "3")
         page.Fill("txtPrice", "lots")
         Assert.Equal("Check the price again", Browser.Click(page, "btnSave").Text("lbforPrice"))
+
+        page = OpenNewForm("No coupon", "2")
+        Assert.Equal("Check the coupon chosen again", Browser.Click(page, "btnSave").Text("lbCouponValidate"))
 
         Assert.Equal(0, CInt(Db.Scalar("SELECT COUNT(*) FROM redeempointsetting")))
     End Sub

@@ -12,7 +12,7 @@
 <tr><td><asp:Label ID="lblRedeemType" runat="server" /></td><td><asp:DropDownList ID="ddlRedeemType" runat="server" AutoPostBack="true" /></td></tr>
 <tr><td><asp:Label ID="lblRedeemPoint" runat="server" /></td><td><asp:TextBox ID="txtPoint" runat="server" /> <asp:Label ID="lblForPoint" runat="server" /> <asp:Label ID="lbPointValidate" runat="server" /></td></tr>
 <tr id="RowPaymentAmount" runat="server" style="display:none;"><td><asp:Label ID="lblPaymentAmount" runat="server" /></td><td><asp:TextBox ID="txtPrice" runat="server" /> <asp:Label ID="lbforPrice" runat="server" /></td></tr>
-<tr id="RowCoupon" runat="server" style="display:none;"><td><asp:Label ID="lblCouponVoucher" runat="server" /></td><td><asp:DropDownList ID="ddlCouponVoucher" runat="server" /> <asp:Label ID="lbCouponValidate" runat="server" /></td></tr>
+<tr id="RowCoupon" runat="server" style="display:none;"><td><asp:Label ID="lblCouponVoucher" runat="server" /></td><td><asp:DropDownList ID="ddlCouponVoucher" runat="server" AppendDataBoundItems="true"><asp:ListItem Value="-1" Text="" /></asp:DropDownList> <asp:Label ID="lbCouponValidate" runat="server" /></td></tr>
 <tr><td><asp:Label ID="lblRemark" runat="server" /></td><td><asp:TextBox ID="txtRemark" runat="server" TextMode="MultiLine" /></td></tr>
 <tr><td><asp:Label ID="lblActivate" runat="server" /></td><td><asp:RadioButtonList ID="rdoActivate" runat="server" RepeatDirection="Horizontal" /></td></tr>
 </table>
