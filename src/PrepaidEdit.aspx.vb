@@ -132,6 +132,7 @@ Partial Class PrepaidEdit
                 End If
             End If
         Catch ex As Exception
+            ErrorMessage.InnerHtml = System.Web.HttpUtility.HtmlEncode(ex.Message)
         End Try
     End Sub
 
@@ -314,7 +315,7 @@ Partial Class PrepaidEdit
                 ' _Month and _Year.
                 If Request.Form("date_enddate_Day") <> "" And Request.Form("date_enddate_Month") <> "" And Request.Form("date_enddate_Year") <> "" And Request.Form("date_enddate_Day") <> "" Then
                     ' An impossible date such as day 31 in February throws here. The outer Catch
-                    ' shows the exception text instead of redirecting.
+                    ' shows the exception's message instead of redirecting.
                     expireDate = New Date(CInt(Request.Form("date_enddate_Year")), CInt(Request.Form("date_enddate_Month")), CInt(Request.Form("date_enddate_Day")))
                 Else
                     lblExpireDateValidate.Text = GetLanguageText(dtLangData, 11, strLangColumnName, "กรุณากำหนดวันหมดอายุ")
@@ -348,15 +349,21 @@ Partial Class PrepaidEdit
             If productID = 0 Then
                 'ADD
                 If tempID <> 0 Then
-                    AddProductPrepaidSetting(tempID, forSystemType, prepaidAmount, selectExpireDate, expireAfterDay, updatedDate)
+                    If Not AddProductPrepaidSetting(tempID, forSystemType, prepaidAmount, selectExpireDate, expireAfterDay, updatedDate) Then
+                        ErrorMessage.InnerHtml = GetLanguageText(dtLangData, 19, strLangColumnName, "บันทึกข้อมูลไม่สำเร็จ")
+                        Exit Sub
+                    End If
                 End If
                 productID = tempID
             Else
                 'UPDATE
-                UpdateProductPrepaidSetting(productID, prepaidAmount, selectExpireDate, expireAfterDay, updatedDate)
+                If Not UpdateProductPrepaidSetting(productID, prepaidAmount, selectExpireDate, expireAfterDay, updatedDate) Then
+                    ErrorMessage.InnerHtml = GetLanguageText(dtLangData, 19, strLangColumnName, "บันทึกข้อมูลไม่สำเร็จ")
+                    Exit Sub
+                End If
             End If
         Catch ex As Exception
-            ErrorMessage.InnerHtml = ex.ToString
+            ErrorMessage.InnerHtml = System.Web.HttpUtility.HtmlEncode(ex.Message)
             Exit Sub
         End Try
 

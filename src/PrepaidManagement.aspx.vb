@@ -50,10 +50,11 @@ Public Class PrepaidManagement
 
                 End If
                 InitialSystemInCombo()
-                DisplayPrepaidInfo()
+                If cboPrepaidSystemType.Items.Count > 0 Then DisplayPrepaidInfo()
             End If
 
         Catch ex As Exception
+            lbResultText.Text = System.Web.HttpUtility.HtmlEncode(ex.Message)
         End Try
     End Sub
 
@@ -143,7 +144,7 @@ Public Class PrepaidManagement
 
                 'Prepaid Product Name
                 strText = tbPrepaidProduct.Rows(i).Item("ProductCode") & " - " & tbPrepaidProduct.Rows(i).Item("ProductName")
-                strHtml.Append("<td>" & strText & "</td>")
+                strHtml.Append("<td>" & System.Web.HttpUtility.HtmlEncode(strText) & "</td>")
 
                 'Prepaid Price
                 strText = Format(tbPrepaidProduct.Rows(i).Item("AddPrepaidAmount"), "#,##0.00")
@@ -168,16 +169,14 @@ Public Class PrepaidManagement
 
                 'Delete
                 strText = GetLanguageText(dtLangData, 9, strLangColumnName, "คุณต้องการลบข้อมูลใช่หรือไม่ ")
-                strHtml.Append("<td  style=""text-align:center;""><a title=""Delete"" onClick=""javascript:return confirm('" & strText & " : " & tbPrepaidProduct.Rows(i).Item("ProductName") & "?')""" & " href=""../Prepaid/PrepaidManagement.aspx?op=2&ProductPrepaidID=" & tbPrepaidProduct.Rows(i).Item("ProductPrepaidID") & """><img src=""../images/BackOffice/delete.png""></a>" & "</td>")
+                strHtml.Append("<td  style=""text-align:center;""><a title=""Delete"" onClick=""javascript:return confirm('" & strText & " : " & System.Web.HttpUtility.HtmlEncode(System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(tbPrepaidProduct.Rows(i).Item("ProductName")))) & "?')""" & " href=""../Prepaid/PrepaidManagement.aspx?op=2&ProductPrepaidID=" & tbPrepaidProduct.Rows(i).Item("ProductPrepaidID") & """><img src=""../images/BackOffice/delete.png""></a>" & "</td>")
 
                 strHtml.Append("</tr>")
 
             Next
         End If
 
-        If strHtml.ToString <> "" Then
-            lbResultText.Text = strHtml.ToString
-        End If
+        lbResultText.Text = strHtml.ToString
 
     End Sub
 

@@ -31,6 +31,19 @@ Public Class PrepaidTests
 
         page = Browser.FollowLink(page, "op=2&ProductPrepaidID=1005")
         Assert.Equal("1001,1002,1004", Db.Column("SELECT ProductPrepaidID FROM productprepaidsetting ORDER BY 1"))
+
+        ' The system type that has no products left shows no rows.
+        page.Fill("cboPrepaidSystemType", "1")
+        Assert.DoesNotContain("Latte", Browser.PostBack(page, "cboPrepaidSystemType").ListText())
+    End Sub
+
+    <Fact>
+    Public Sub ListShowsANameWithQuoteAndMarkupAsWrittenAndInItsDeleteQuestion()
+        Db.Exec("INSERT INTO products VALUES (1006,'P1006','Kid''s cup <L>',31,0)")
+        Db.Exec("INSERT INTO productprepaidsetting(ProductPrepaidID,AddPrepaidAmount) VALUES (1006,100)")
+        Dim page = Browser.Open("Prepaid/PrepaidManagement.aspx")
+        Assert.Contains("P1006 - Kid's cup <L>", page.ListText())
+        Assert.Contains(": Kid\u0027s cup \u003cL\u003e?')", page.FindLink("op=2&ProductPrepaidID=1006").GetAttribute("onClick"))
     End Sub
 
     Private Function AddForm(code As String, amount As String, expire As String) As IDocument
@@ -70,6 +83,12 @@ Public Class PrepaidTests
         Browser.Click(page, "btnUpdate")
 
         Assert.Equal("1500.00 - 7", Db.Column("SELECT CONCAT_WS(' ',AddPrepaidAmount,IFNULL(ExpireDate,'-'),ExpireDateAfterCreate) FROM productprepaidsetting"))
+
+        ' An amount that the column cannot hold is not saved, and the page says so.
+        page = Browser.Open("Prepaid/PrepaidEdit.aspx?op=1&ProductPrepaidID=1002&SystemType=0")
+        page.Fill("txtPrepaidAmount", "100000000000000000000")
+        Assert.Equal("The data could not be saved", Browser.Click(page, "btnUpdate").Text("ErrorMessage"))
+        Assert.Equal("1500.00", Db.Column("SELECT AddPrepaidAmount FROM productprepaidsetting"))
     End Sub
 
     <Fact>
@@ -81,6 +100,12 @@ Public Class PrepaidTests
         Assert.Equal("Please set the Prepaid Amount", Browser.Click(AddForm("P1001", "five", "optNoExpire"), "btnSave").Text("lblPrepaidAmountValidate"))
         Assert.Equal("Please set the number of days to expiry", Browser.Click(AddForm("P1001", "500", "optExpireAfter"), "btnSave").Text("lblExpireAfterDayValidate"))
         Assert.Equal("Please set the expiry date", Browser.Click(AddForm("P1001", "500", "optExpireDate"), "btnSave").Text("lblExpireDateValidate"))
+        Dim page = AddForm("P1001", "500", "optExpireDate")
+        page.Fill("date_enddate_Day", "31")
+        page.Fill("date_enddate_Month", "2")
+        page.Fill("date_enddate_Year", "2027")
+        Assert.Equal(NotADate, Browser.Click(page, "btnSave").Text("ErrorMessage"))
+        Assert.Equal("The data could not be saved", Browser.Click(AddForm("P1001", "100000000000000000000", "optNoExpire"), "btnSave").Text("ErrorMessage"))
         Assert.Equal("1004", Db.Column("SELECT ProductPrepaidID FROM productprepaidsetting"))
     End Sub
 End Class

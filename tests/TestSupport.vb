@@ -166,8 +166,8 @@ Public MustInherit Class PageTest
         Db.Reset()
     End Sub
 
-    ' Ticks boxes 1 and 2 and saves, then box 3: the links that linksSql reads are replaced each
-    ' time, the page shows the saved boxes ticked, and the setting's UpdateDate is stamped.
+    ' Ticks boxes 1 and 2 and saves, then box 3, then none: the links that linksSql reads are
+    ' replaced each time, the page shows the saved boxes ticked, and the setting's UpdateDate is stamped.
     Protected Sub TickSaveAndReplace(path As String, linksSql As String, updateDateSql As String)
         Dim page = Browser.Open(path)
         page.Fill("selList", "1", "2")
@@ -180,8 +180,20 @@ Public MustInherit Class PageTest
         page.Fill("selList", "3")
         Browser.Click(page, "btnUpdate")
         Assert.Equal("3", Db.Column(linksSql))
-        Assert.Equal({"3"}, Browser.Open(path).Ticked("selList"))
+        page = Browser.Open(path)
+        Assert.Equal({"3"}, page.Ticked("selList"))
+
+        page.Fill("selList")
+        Browser.Click(page, "btnUpdate")
+        Assert.Equal("", Db.Column(linksSql))
     End Sub
+
+    ' What a page shows for a date such as 31 February, and for a number that is not one.
+    Protected Const NotADate = "Year, Month, and Day parameters describe an un-representable DateTime."
+
+    Protected Shared Function NotAnInteger(text As String) As String
+        Return $"Conversion from string ""{text}"" to type 'Integer' is not valid."
+    End Function
 
     ' Two shops (11 and 12), each with a product group of two departments holding products;
     ' product 1003 is deleted. Shop 11: group 21 (depts 31, 32), products 1001-1003 in 31, 1004 in 32.
