@@ -138,6 +138,11 @@ Partial Public Class RedeemEdit
                                 ' deleted/activated filter.
                                 dtVoucherDetail = GetVoucherDetail(couponVoucherTypeId, op)
                                 If dtVoucherDetail.Rows.Count > 0 Then
+                                    ' A voucher type deleted or switched off since is not in the list
+                                    ' of active ones; it is added so that the rule keeps it.
+                                    If ddlCouponVoucher.Items.FindByValue(CStr(dtVoucherDetail.Rows(0).Item("VoucherTypeId"))) Is Nothing Then
+                                        ddlCouponVoucher.Items.Add(New ListItem(CStr(dtVoucherDetail.Rows(0).Item("VoucherTypeName")), CStr(dtVoucherDetail.Rows(0).Item("VoucherTypeId"))))
+                                    End If
                                     ddlCouponVoucher.SelectedValue = CStr(dtVoucherDetail.Rows(0).Item("VoucherTypeId"))
                                 End If
 
@@ -166,7 +171,7 @@ Partial Public Class RedeemEdit
             End If
 
         Catch ex As Exception
-            lbError.Text = ex.ToString
+            lbError.Text = System.Web.HttpUtility.HtmlEncode(ex.Message)
         End Try
     End Sub
 
@@ -432,7 +437,7 @@ Partial Public Class RedeemEdit
             End If
 
         Catch ex As Exception
-            lbError.Text = ex.ToString
+            lbError.Text = System.Web.HttpUtility.HtmlEncode(ex.Message)
             Exit Sub
         End Try
 

@@ -37,7 +37,7 @@ Public Class RedeemManagement
                 Me.ShowReport()
             End If
         Catch ex As Exception
-            lbResultText.Text = ex.ToString
+            lbResultText.Text = System.Web.HttpUtility.HtmlEncode(ex.Message)
         End Try
 
     End Sub

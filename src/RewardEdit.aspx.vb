@@ -150,6 +150,7 @@ Partial Public Class RewardEdit
                 End If
             End If
         Catch ex As Exception
+            ErrorMessage.InnerHtml = System.Web.HttpUtility.HtmlEncode(ex.Message)
         End Try
     End Sub
 
@@ -297,16 +298,21 @@ Partial Public Class RewardEdit
             Next
         End If
 
+        ' The setting row and its payment rows are written in one transaction, so a failing
+        ' payment batch leaves no setting row behind.
+        Dim trnSetting As MySqlTransaction = objCnn.BeginTransaction()
         Try
-            Dim cmdSetting As New MySqlCommand(strSql, objCnn)
+            Dim cmdSetting As New MySqlCommand(strSql, objCnn, trnSetting)
             cmdSetting.Parameters.AddWithValue("@RewardName", cleanRewardName)
             cmdSetting.Parameters.AddWithValue("@Description", cleanDescription)
             cmdSetting.ExecuteNonQuery()
             If (sqlPayment <> "") Then objDB.sqlExecute(sqlPayment, objCnn)
+            trnSetting.Commit()
             ' The function returns the new id. It returns 0 when either the setting insert or the
             ' payment batch throws.
             CreateRewardPointSetting = maxId
         Catch ex As Exception
+            trnSetting.Rollback()
             CreateRewardPointSetting = 0
         End Try
     End Function
@@ -355,7 +361,7 @@ Partial Public Class RewardEdit
     ''' <summary>
     ''' An id of 0 creates a new reward, and any other id updates that reward. The checks run in
     ''' order: start date, price, points, start amount, payment types. The first failure writes its
-    ''' message to its label and returns without saving or redirecting.
+    ''' message to its label and returns without saving or redirecting; so does a failed save.
     ''' </summary>
     Private Sub AddOrUpdateRewardPointSetting(ByVal rewardPointID As Integer)
 
@@ -433,12 +439,19 @@ Partial Public Class RewardEdit
 
             If rewardPointID = 0 Then
                 rewardPointID = CreateRewardPointSetting(txtRewardName.Text, sStartDate, sEndDate, CInt(rdoActivate.SelectedValue), pricePerMoneyCalculate, pointPerPrice, CInt(ddlRewardPointBaseOn.SelectedValue), startPointForCalculate, CInt(ddlRounding.SelectedValue), CInt(rdoServiceCharge.SelectedValue), CInt(rdoBonusProduct.SelectedValue), txtRemark.Text, staffId)
+                If rewardPointID = 0 Then
+                    ErrorMessage.InnerHtml = BackOfficeReport.GetLanguageText(dtLangData, 23, strLangColumnName, "บันทึกข้อมูลไม่สำเร็จ")
+                    Return
+                End If
             Else
-                UpdateRewardPointSetting(rewardPointID, txtRewardName.Text, sStartDate, sEndDate, CInt(rdoActivate.SelectedValue), pricePerMoneyCalculate, pointPerPrice, CInt(ddlRewardPointBaseOn.SelectedValue), startPointForCalculate, CInt(ddlRounding.SelectedValue), CInt(rdoServiceCharge.SelectedValue), CInt(rdoBonusProduct.SelectedValue), txtRemark.Text, staffId)
+                If Not UpdateRewardPointSetting(rewardPointID, txtRewardName.Text, sStartDate, sEndDate, CInt(rdoActivate.SelectedValue), pricePerMoneyCalculate, pointPerPrice, CInt(ddlRewardPointBaseOn.SelectedValue), startPointForCalculate, CInt(ddlRounding.SelectedValue), CInt(rdoServiceCharge.SelectedValue), CInt(rdoBonusProduct.SelectedValue), txtRemark.Text, staffId) Then
+                    ErrorMessage.InnerHtml = BackOfficeReport.GetLanguageText(dtLangData, 23, strLangColumnName, "บันทึกข้อมูลไม่สำเร็จ")
+                    Return
+                End If
             End If
 
         Catch ex As Exception
-            ErrorMessage.InnerHtml = ex.ToString()
+            ErrorMessage.InnerHtml = System.Web.HttpUtility.HtmlEncode(ex.Message)
             Return
         End Try
 

@@ -49,7 +49,7 @@ Partial Public Class RewardManagement
                 ShowReport()
             End If
         Catch ex As Exception
-
+            lbResultText.Text = HttpUtility.HtmlEncode(ex.Message)
         End Try
     End Sub
 

@@ -174,6 +174,7 @@ Public Class RewardSpecial
 
 
         Catch ex As Exception
+            ErrorMessage.InnerHtml = System.Web.HttpUtility.HtmlEncode(ex.Message)
         End Try
 
     End Sub
@@ -447,15 +448,21 @@ Public Class RewardSpecial
             End If
 
             If _specialRewardId > 0 Then
-                Me.UpdateRewardPointSpecialSetting(_rewardId, _specialRewardId, cFromDate, cToDate, Perprice, PerPoint, CInt(rdoIsInMonthOfBirthDay.SelectedValue), dayBeforeBirthDay, dayAfterBirthDay, forMemberBirthDay)
+                If Me.UpdateRewardPointSpecialSetting(_rewardId, _specialRewardId, cFromDate, cToDate, Perprice, PerPoint, CInt(rdoIsInMonthOfBirthDay.SelectedValue), dayBeforeBirthDay, dayAfterBirthDay, forMemberBirthDay) = 0 Then
+                    ErrorMessage.InnerHtml = GetLanguageText(dtLangData, 33, strLangColumnName, "บันทึกข้อมูลไม่สำเร็จ")
+                    Return
+                End If
                 Response.Redirect("../Reward/RewardSpecial.aspx?op=0&rewardid=" & _rewardId)
             Else
-                Me.CreateRewardPointSpecialSetting(_rewardId, cFromDate, cToDate, Perprice, PerPoint, CInt(rdoIsInMonthOfBirthDay.SelectedValue), dayBeforeBirthDay, dayAfterBirthDay, forMemberBirthDay)
+                If Me.CreateRewardPointSpecialSetting(_rewardId, cFromDate, cToDate, Perprice, PerPoint, CInt(rdoIsInMonthOfBirthDay.SelectedValue), dayBeforeBirthDay, dayAfterBirthDay, forMemberBirthDay) = 0 Then
+                    ErrorMessage.InnerHtml = GetLanguageText(dtLangData, 33, strLangColumnName, "บันทึกข้อมูลไม่สำเร็จ")
+                    Return
+                End If
                 ShowReport(_rewardId, 0)
             End If
 
         Catch ex As Exception
-            ErrorMessage.InnerHtml = ex.ToString()
+            ErrorMessage.InnerHtml = System.Web.HttpUtility.HtmlEncode(ex.Message)
             Return
         End Try
 

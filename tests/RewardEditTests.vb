@@ -78,6 +78,14 @@ Public Class RewardEditTests
 
         Assert.Equal("New 200.00", Db.Column("SELECT CONCAT(RewardName,' ',CalculatePrice) FROM rewardpointsetting"))
         Assert.Equal("3", Db.Column("SELECT PayTypeID FROM rewardpointpaymentsetting WHERE RewardSettingID=7"))
+
+        ' A price that the column cannot hold is not saved, and the page says so.
+        page = Browser.Open("Reward/RewardEdit.aspx?op=1&rewardid=7")
+        page.Fill("txtPrice", "100000000000000000000")
+        Assert.Equal("The data could not be saved", Browser.Click(page, "btnUpdate").Text("ErrorMessage"))
+        Assert.Equal("New 200.00", Db.Column("SELECT CONCAT(RewardName,' ',CalculatePrice) FROM rewardpointsetting"))
+
+        Assert.Equal(NotAnInteger("x"), Browser.Open("Reward/RewardEdit.aspx?op=1&rewardid=x").Text("ErrorMessage"))
     End Sub
 
     <Fact>
@@ -95,6 +103,15 @@ Public Class RewardEditTests
         page = OpenNewForm("No pay type", "3")
         page = Browser.Click(page, "btnSave")
         Assert.Equal("Check the payment types chosen again", page.Text("lbForPaytypeValidate"))
+
+        page = OpenNewForm("31 February", "1")
+        page.Fill("date_startdate_Day", "31")
+        page.Fill("date_startdate_Month", "2")
+        Assert.Equal(NotADate, Browser.Click(page, "btnSave").Text("ErrorMessage"))
+
+        page = OpenNewForm("Too dear", "1")
+        page.Fill("txtPrice", "100000000000000000000")
+        Assert.Equal("The data could not be saved", Browser.Click(page, "btnSave").Text("ErrorMessage"))
 
         Assert.Equal(0, CInt(Db.Scalar("SELECT COUNT(*) FROM rewardpointsetting")))
     End Sub

@@ -66,6 +66,11 @@ Public Class RewardSpecialTests
         page.Fill("txtPointForSpecialDay", "5")
         page = Browser.Click(page, "btnSave")
         Assert.Equal("Check the price or number of items again", page.Text("lbRewardTypeValidateForSpecialDay"))
+
+        page.Fill("txtPriceForSpecialDay", "10")
+        page.Fill("date_startdate_Day", "31")
+        page.Fill("date_startdate_Month", "2")
+        Assert.Equal(NotADate, Browser.Click(page, "btnSave").Text("ErrorMessage"))
         Assert.Equal(0, CInt(Db.Scalar("SELECT COUNT(*) FROM rewardpointspecialdaysetting")))
     End Sub
 End Class
