@@ -37,7 +37,7 @@ Partial Class RedeemApplyToShop
                 ShowShopData()
             End If
         Catch ex As Exception
-
+            lbResponseText.Text = System.Web.HttpUtility.HtmlEncode(ex.Message)
         End Try
 
     End Sub
@@ -75,7 +75,7 @@ Partial Class RedeemApplyToShop
                 End If
                 htmlData.Append("<tr>")
                 htmlData.Append("<td style=""text-align:center;"">" & "<input type=""checkbox"" name=""selList"" value=""" & dt.Rows(i).Item("productlevelid") & """" & checkStatus & ">" & "</td>")
-                htmlData.Append("<td>&nbsp;" & dt.Rows(i).Item("ProductLevelName") & "</td>")
+                htmlData.Append("<td>&nbsp;" & System.Web.HttpUtility.HtmlEncode(Convert.ToString(dt.Rows(i).Item("ProductLevelName"))) & "</td>")
                 htmlData.Append("</tr>")
             Next
         End If
@@ -97,8 +97,8 @@ Partial Class RedeemApplyToShop
         Dim strsql As String = ""
 
         strsql = "SELECT pl.productlevelid,CONCAT(pl.productlevelcode,' : ',pl.productlevelname)AS productlevelname,rw.ShopID " & _
-                 "FROM productlevel pl LEFT JOIN redeempointshoplink rw ON pl.ProductLevelID=rw.ShopID " & _
-                 "WHERE pl.deleted=0 AND rw.ShopID IS NULL AND rw.RedeemId=" & rewardId
+                 "FROM productlevel pl LEFT JOIN redeempointshoplink rw ON pl.ProductLevelID=rw.ShopID AND rw.RedeemId=" & rewardId & _
+                 " WHERE pl.deleted=0 AND rw.ShopID IS NULL"
 
         Return objDB.List(strsql, objCnn)
     End Function
@@ -131,11 +131,13 @@ Partial Class RedeemApplyToShop
             shopid = String.Join(",", safeIds)
         End If
 
-        ' Deleting and then inserting in one batch replaces the offer's whole shop set. An id with
-        ' no productlevel row adds no link.
-        strsql = "DELETE FROM redeempointshoplink WHERE RedeemId=" & redeemID & ";" _
-                 & "INSERT INTO redeempointshoplink SELECT " & redeemID & ",productlevelid FROM productlevel " _
+        ' Deleting and then inserting in one batch replaces the offer's whole shop set; with no id
+        ' the offer keeps no shop. An id with no productlevel row adds no link.
+        strsql = "DELETE FROM redeempointshoplink WHERE RedeemId=" & redeemID & ";"
+        If shopid <> "" Then
+            strsql &= "INSERT INTO redeempointshoplink SELECT " & redeemID & ",productlevelid FROM productlevel " _
                  & "WHERE productlevelid IN(" & shopid & ");"
+        End If
 
         objDB.sqlExecute(strsql, objCnn)
 
@@ -155,10 +157,8 @@ Partial Class RedeemApplyToShop
 
         Try
             shopID = Request.Form("selList")
-            ' When no box is ticked, nothing is written and the existing links stay as they were.
-            If shopID <> "" Then
-                ApplyShopData(shopID, _RedeemId)
-            End If
+            ' When no box is ticked, the offer's existing links are removed.
+            ApplyShopData(shopID, _RedeemId)
 
             ' The table is rebuilt here because postbacks skip the first build in Page_Load. This
             ' makes the boxes show the saved state.
@@ -167,7 +167,7 @@ Partial Class RedeemApplyToShop
 
 
         Catch ex As Exception
-            lbResponseText.Text = ex.ToString
+            lbResponseText.Text = System.Web.HttpUtility.HtmlEncode(ex.Message)
         End Try
     End Sub
 

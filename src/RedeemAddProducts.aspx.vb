@@ -114,7 +114,7 @@ Partial Public Class RedeemAddProducts
             lbLink.InnerHtml = urlLink
 
         Catch ex As Exception
-
+            lbResponseText.Text = System.Web.HttpUtility.HtmlEncode(ex.Message)
         End Try
 
 
@@ -210,14 +210,14 @@ Partial Public Class RedeemAddProducts
                 End If
                 sb.Append("<tr>")
                 sb.Append("<td style=""text-align:center;""><input type=""checkbox"" name=""selList"" value=""" & dt.Rows(i)("ProductGroupID") & """" & chk & "></td>")
-                sb.Append("<td>&nbsp;" & dt.Rows(i)("ProductGroupCode") & "</td>")
+                sb.Append("<td>&nbsp;" & System.Web.HttpUtility.HtmlEncode(Convert.ToString(dt.Rows(i)("ProductGroupCode"))) & "</td>")
 
                 sb.Append("<td>&nbsp;" _
                          & "<a href=""../Redeem/RedeemAddProducts.aspx?op=1&shopid=" _
                          & ddlShopInfo.SelectedValue & "&RedeemId=" _
                          & RedeemId & "&groupid=" _
                          & dt.Rows(i)("ProductGroupID") & """>" _
-                         & dt.Rows(i)("ProductGroupName") & "</a></td>")
+                         & System.Web.HttpUtility.HtmlEncode(Convert.ToString(dt.Rows(i)("ProductGroupName"))) & "</a></td>")
 
                 sb.Append("</tr>")
             Next
@@ -258,7 +258,7 @@ Partial Public Class RedeemAddProducts
                 End If
                 sb.Append("<tr>")
                 sb.Append("<td style=""text-align:center;""><input type=""checkbox"" name=""selList"" value=""" & dt.Rows(i)("ProductDeptID") & """" & chk & "></td>")
-                sb.Append("<td>&nbsp;" & dt.Rows(i)("ProductDeptCode") & "</td>")
+                sb.Append("<td>&nbsp;" & System.Web.HttpUtility.HtmlEncode(Convert.ToString(dt.Rows(i)("ProductDeptCode"))) & "</td>")
 
                 sb.Append("<td>&nbsp;" _
                          & "<a href=""../Redeem/RedeemAddProducts.aspx?op=2&shopid=" _
@@ -266,7 +266,7 @@ Partial Public Class RedeemAddProducts
                          & RedeemId & "&groupid=" _
                          & groupId & "&deptid=" _
                          & dt.Rows(i)("ProductDeptID") & """>" _
-                         & dt.Rows(i)("ProductDeptName") & "</a></td>")
+                         & System.Web.HttpUtility.HtmlEncode(Convert.ToString(dt.Rows(i)("ProductDeptName"))) & "</a></td>")
 
                 sb.Append("</tr>")
             Next
@@ -306,8 +306,8 @@ Partial Public Class RedeemAddProducts
                 End If
                 sb.Append("<tr>")
                 sb.Append("<td style=""text-align:center;""><input type=""checkbox"" name=""selList"" value=""" & dt.Rows(i)("ProductID") & """" & chk & "></td>")
-                sb.Append("<td>&nbsp;" & dt.Rows(i)("ProductCode") & "</td>")
-                sb.Append("<td>&nbsp;" & dt.Rows(i)("ProductName") & "</td>")
+                sb.Append("<td>&nbsp;" & System.Web.HttpUtility.HtmlEncode(Convert.ToString(dt.Rows(i)("ProductCode"))) & "</td>")
+                sb.Append("<td>&nbsp;" & System.Web.HttpUtility.HtmlEncode(Convert.ToString(dt.Rows(i)("ProductName"))) & "</td>")
                 sb.Append("</tr>")
             Next
         End If
@@ -457,18 +457,14 @@ Partial Public Class RedeemAddProducts
         Dim str_group As String
         Dim str_dept As String
 
-        If Request.QueryString("op") Is Nothing Then
-            operation = 0
-        Else
-            operation = Request.QueryString("op")
-        End If
+        ' The table is redrawn in the view that was saved (hdViewPage 1 to 3), which a change of
+        ' shop or group may have switched from the op of the query string (0 to 2).
+        operation = Val(hdViewPage.Value) - 1
 
         getData = GetIdList(Request.Form("selList"))
 
-        ' With nothing ticked, no delete, insert or timestamp update runs, so saving with every
-        ' box unticked leaves the offer unchanged.
-        If getData <> "" Then
-
+        ' With nothing ticked, the delete still runs, so saving with every box unticked removes
+        ' the offer's products in the scope shown.
             Try
 
                 '-----Delete-----
@@ -541,8 +537,10 @@ Partial Public Class RedeemAddProducts
                         str = str & ")"
                     Case Else
 
-                        ' View 1 (product groups) adds no further filter, so the delete covers
-                        ' every product of this offer in the selected shop.
+                        ' View 1 (product groups) leaves out the ticked groups, so the delete covers
+                        ' every product of this offer in the selected shop under an unticked group,
+                        ' and a ticked group keeps the products it has.
+                        If getData <> "" Then str = str & " AND g.ProductGroupID NOT IN(" & getData & ")"
                         str = str & ")"
 
                 End Select
@@ -560,11 +558,18 @@ Partial Public Class RedeemAddProducts
                         " And g.productlevelid=" & CInt(ddlShopInfo.SelectedValue)
 
                     ' The insert takes every non-deleted product in the selected shop under the
-                    ' ticked ids, so ticking a group or department adds all of its products.
+                    ' ticked ids, so ticking a department, or a group with none yet, adds all of
+                    ' its products.
                     Select Case hdViewPage.Value
                         Case ("1")
 
+                            ' Only a ticked group that holds none of the offer's products takes
+                            ' all of them.
                             str = str & " AND g.ProductGroupID in(" & getData & ")"
+                            str = str & " AND g.ProductGroupID NOT IN(SELECT d2.ProductGroupID FROM productdept d2" & _
+                                " INNER JOIN products p2 ON d2.ProductDeptID=p2.ProductDeptID" & _
+                                " INNER JOIN redeempointproduct rp ON p2.ProductID=rp.ProductID" & _
+                                " WHERE p2.Deleted=0 AND rp.RedeemId=" & RedeemId & ")"
                         Case ("2")
                             str = str & "  AND d.ProductDeptID in(" & getData & ")"
 
@@ -584,9 +589,9 @@ Partial Public Class RedeemAddProducts
                         " Where RedeemID = " & RedeemId
                 objDB.sqlExecute(str, objCnn)
 
-                ' op from the query string is numbered differently from hdViewPage: op 0 shows
-                ' groups (view 1), op 1 departments (view 2), op 2 products (view 3). The table is
-                ' rebuilt so the check marks show the saved state.
+                ' operation is numbered like op, one below hdViewPage: 0 shows groups (view 1), 1
+                ' departments (view 2), 2 products (view 3). The table is rebuilt so the check marks
+                ' show the saved state.
                 Select Case operation
                     Case 0
                         ShowProductGroup(CInt(ddlShopInfo.SelectedValue), RedeemId)
@@ -601,9 +606,8 @@ Partial Public Class RedeemAddProducts
                 lbResponseText.Text = GetLanguageText(dtLangData, 13, strLangColumnName, "ปรับปรุ่งข้อมูลเรียบร้อยแล้ว.")
 
             Catch ex As Exception
-                lbResponseText.Text = ex.ToString
+                lbResponseText.Text = System.Web.HttpUtility.HtmlEncode(ex.Message)
             End Try
-        End If
 
     End Sub
 
@@ -616,11 +620,9 @@ Partial Public Class RedeemAddProducts
         Dim getData As String = ""
         Dim operation As Integer
 
-        If Request.QueryString("op") Is Nothing Then
-            operation = 0
-        Else
-            operation = Request.QueryString("op")
-        End If
+        ' The table is redrawn in the view that was saved (hdViewPage 1 to 3), which a change of
+        ' shop or group may have switched from the op of the query string (0 to 2).
+        operation = Val(hdViewPage.Value) - 1
 
         getData = GetIdList(Request.Form("selList"))
 
@@ -668,7 +670,7 @@ Partial Public Class RedeemAddProducts
                 lbResponseText.Text = GetLanguageText(dtLangData, 14, strLangColumnName, "ลบข้อมูลสินค้าสินค้าเรียบร้อยแล้ว")
 
             Catch ex As Exception
-                lbResponseText.Text = ex.ToString
+                lbResponseText.Text = System.Web.HttpUtility.HtmlEncode(ex.Message)
             End Try
         End If
     End Sub

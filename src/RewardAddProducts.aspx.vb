@@ -100,6 +100,7 @@ Partial Class RewardAddProducts
             lbLink.InnerHtml = urlLink
 
         Catch ex As Exception
+            lbResponseText.Text = HttpUtility.HtmlEncode(ex.Message)
         End Try
 
     End Sub
@@ -190,8 +191,8 @@ Partial Class RewardAddProducts
                 End If
                 objSB.Append("<tr>")
                 objSB.Append("<td style=""text-align:center;""><input type=""checkbox"" name=""selList"" value=""" & dt.Rows(i)("ProductGroupID") & """" & strCheck & "></td>")
-                objSB.Append("<td>&nbsp;" & dt.Rows(i)("ProductGroupCode") & "</td>")
-                objSB.Append("<td>&nbsp;<a href=""../Reward/RewardAddProducts.aspx?" + "op=1&shopid=" + ddlShopInfo.SelectedValue + "&rewardid=" & rewardId & "&PointBaseOn=" & forPointBaseOn & "&groupid=" & dt.Rows(i)("ProductGroupID") & """>" & dt.Rows(i)("ProductGroupName") & "</a></td>")
+                objSB.Append("<td>&nbsp;" & HttpUtility.HtmlEncode(Convert.ToString(dt.Rows(i)("ProductGroupCode"))) & "</td>")
+                objSB.Append("<td>&nbsp;<a href=""../Reward/RewardAddProducts.aspx?" + "op=1&shopid=" + ddlShopInfo.SelectedValue + "&rewardid=" & rewardId & "&PointBaseOn=" & forPointBaseOn & "&groupid=" & dt.Rows(i)("ProductGroupID") & """>" & HttpUtility.HtmlEncode(Convert.ToString(dt.Rows(i)("ProductGroupName"))) & "</a></td>")
 
                 objSB.Append("</tr>")
             Next
@@ -232,8 +233,8 @@ Partial Class RewardAddProducts
                 End If
                 objSB.Append("<tr>")
                 objSB.Append("<td style=""text-align:center;""><input type=""checkbox"" name=""selList"" value=""" & dt.Rows(i)("ProductDeptID") & """" & strCheck & "></td>")
-                objSB.Append("<td>&nbsp;" & dt.Rows(i)("ProductDeptCode") & "</td>")
-                objSB.Append("<td>&nbsp;<a href=""../Reward/RewardAddProducts.aspx?" + "op=2&shopid=" + Request.QueryString("shopid") + "&rewardid=" & rewardId & "&PointBaseOn=" & forPointBaseOn & "&groupid=" & groupId & "&deptid=" & dt.Rows(i)("ProductDeptID") & """>" & dt.Rows(i)("ProductDeptName") & "</a></td>")
+                objSB.Append("<td>&nbsp;" & HttpUtility.HtmlEncode(Convert.ToString(dt.Rows(i)("ProductDeptCode"))) & "</td>")
+                objSB.Append("<td>&nbsp;<a href=""../Reward/RewardAddProducts.aspx?" + "op=2&shopid=" + Request.QueryString("shopid") + "&rewardid=" & rewardId & "&PointBaseOn=" & forPointBaseOn & "&groupid=" & groupId & "&deptid=" & dt.Rows(i)("ProductDeptID") & """>" & HttpUtility.HtmlEncode(Convert.ToString(dt.Rows(i)("ProductDeptName"))) & "</a></td>")
 
                 objSB.Append("</tr>")
             Next
@@ -274,8 +275,8 @@ Partial Class RewardAddProducts
                 End If
                 objSB.Append("<tr>")
                 objSB.Append("<td style=""text-align:center;""><input type=""checkbox"" name=""selList"" value=""" & dt.Rows(i)("ProductID") & """" & strCheck & "></td>")
-                objSB.Append("<td>&nbsp;" & dt.Rows(i)("ProductCode") & "</td>")
-                objSB.Append("<td>&nbsp;" & dt.Rows(i)("ProductName") & "</td>")
+                objSB.Append("<td>&nbsp;" & HttpUtility.HtmlEncode(Convert.ToString(dt.Rows(i)("ProductCode"))) & "</td>")
+                objSB.Append("<td>&nbsp;" & HttpUtility.HtmlEncode(Convert.ToString(dt.Rows(i)("ProductName"))) & "</td>")
                 objSB.Append("</tr>")
             Next
         End If
@@ -406,14 +407,11 @@ Partial Class RewardAddProducts
         Dim strDeptList As String = ""
         Dim strGroupList As String = ""
 
-        If (Request.QueryString("op") Is Nothing) Then
-            viewPage = 0
-        Else
-            viewPage = Request.QueryString("op")
-        End If
+        ' The table is redrawn in the view that was saved (hdViewPage 1 to 3), which a change of
+        ' shop or group may have switched from the op of the query string (0 to 2).
+        viewPage = Val(hdViewPage.Value) - 1
 
         strList = ToIdList(Request.Form("selList"))
-        If strList = "" Then Exit Sub
 
         Try
             strsql = "DELETE FROM rewardpointproductsetting WHERE RewardSettingID=" & rewardId & _
@@ -452,6 +450,9 @@ Partial Class RewardAddProducts
                     End If
                     strsql += ")"
                 Case Else
+                    ' In the group view a ticked group keeps the products it has; the insert below
+                    ' fills only the ticked groups that have none.
+                    If strList <> "" Then strsql += " AND g.ProductGroupID NOT IN(" & strList & ")"
                     strsql += ")"
             End Select
 
@@ -466,6 +467,10 @@ Partial Class RewardAddProducts
                 Select Case hdViewPage.Value
                     Case 1
                         strsql += " AND g.ProductGroupID in(" & strList & ")"
+                        strsql += " AND g.ProductGroupID NOT IN(SELECT d2.ProductGroupID FROM productdept d2 " & _
+                            "INNER JOIN products p2 ON d2.ProductDeptID=p2.ProductDeptID " & _
+                            "INNER JOIN rewardpointproductsetting rw ON p2.ProductID=rw.ProductID " & _
+                            "WHERE p2.Deleted=0 AND rw.RewardSettingID=" & rewardId & ")"
                     Case 2
                         strsql += "  AND d.ProductDeptID in(" & strList & ")"
                     Case 3
@@ -485,7 +490,7 @@ Partial Class RewardAddProducts
             End Select
             lbResponseText.Text = GetLanguageText(dtLangData, 14, strLangColumnName, "ปรับปรุ่งข้อมูลเรียบร้อยแล้ว.")
         Catch ex As Exception
-            lbResponseText.Text = ex.ToString
+            lbResponseText.Text = System.Web.HttpUtility.HtmlEncode(ex.Message)
         End Try
     End Sub
 
@@ -498,11 +503,9 @@ Partial Class RewardAddProducts
         Dim strList As String = ""
         Dim viewPage As Integer
 
-        If (Request.QueryString("op") Is Nothing) Then
-            viewPage = 0
-        Else
-            viewPage = Request.QueryString("op")
-        End If
+        ' The table is redrawn in the view that was saved (hdViewPage 1 to 3), which a change of
+        ' shop or group may have switched from the op of the query string (0 to 2).
+        viewPage = Val(hdViewPage.Value) - 1
 
         strList = ToIdList(Request.Form("selList"))
         If strList = "" Then Exit Sub
@@ -538,7 +541,7 @@ Partial Class RewardAddProducts
             End Select
             lbResponseText.Text = GetLanguageText(dtLangData, 6, strLangColumnName, "ลบข้อมูลสินค้าสินค้าเรียบร้อยแล้ว")
         Catch ex As Exception
-            lbResponseText.Text = ex.ToString
+            lbResponseText.Text = System.Web.HttpUtility.HtmlEncode(ex.Message)
         End Try
     End Sub
 

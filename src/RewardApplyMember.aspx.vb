@@ -38,7 +38,7 @@ Partial Public Class RewardApplyMember
 
             End If
         Catch ex As Exception
-
+            lbResponseText.Text = System.Web.HttpUtility.HtmlEncode(ex.Message)
         End Try
 
 
@@ -83,7 +83,7 @@ Partial Public Class RewardApplyMember
 
                 sbHTML.Append("<tr>")
                 sbHTML.Append("<td style=""text-align:center;""><input type=""checkbox"" name=""selList"" value=""" & dt.Rows(i).Item("membergroupid") & """" & strChecked & "></td>")
-                sbHTML.Append("<td>&nbsp;" & dt.Rows(i).Item("membergroupname") & "</td>")
+                sbHTML.Append("<td>&nbsp;" & System.Web.HttpUtility.HtmlEncode(Convert.ToString(dt.Rows(i).Item("membergroupname"))) & "</td>")
                 sbHTML.Append("</tr>")
             Next
         End If
@@ -122,12 +122,14 @@ Partial Public Class RewardApplyMember
             Next
             shopid = String.Join(",", idList)
         End If
-        ' Delete runs first so the new list replaces the old one without duplicates. Ids with no
-        ' membergroup row are skipped by INSERT ... SELECT. With no column list, the values follow
-        ' the table's column order: reward id, then group id.
-        strSQL = "DELETE FROM rewardpointmembergroupsetting WHERE RewardSettingID=" & rewardid & ";" & _
-                 "INSERT INTO rewardpointmembergroupsetting SELECT " & rewardid & ",membergroupid " & _
+        ' Delete runs first so the new list replaces the old one without duplicates; an empty list
+        ' leaves no group. Ids with no membergroup row are skipped by INSERT ... SELECT. With no
+        ' column list, the values follow the table's column order: reward id, then group id.
+        strSQL = "DELETE FROM rewardpointmembergroupsetting WHERE RewardSettingID=" & rewardid & ";"
+        If shopid <> "" Then
+            strSQL &= "INSERT INTO rewardpointmembergroupsetting SELECT " & rewardid & ",membergroupid " & _
                  "FROM membergroup WHERE membergroupid IN(" & shopid & ");"
+        End If
         objDB.sqlExecute(strSQL, objCnn)
 
         'Master Confirmation Process on BackOffice / Client เตรียมส่ง Flag Date Time message ไปที่ Prepaid Server.
@@ -152,16 +154,13 @@ Partial Public Class RewardApplyMember
         Dim strArr As String = ""
         Try
             strArr = Request.Form("selList")
-            ' With no box ticked the field is absent; Nothing equals "" in VB, so no save runs and
-            ' the stored list is kept.
-            If (strArr <> "") Then
-                ApplyMemberGroupData(strArr, _rewardId)
-            End If
+            ' With no box ticked the field is absent, and the stored list is emptied.
+            ApplyMemberGroupData(strArr, _rewardId)
             ' Rebuilt here because Page_Load builds the table only on first load.
             ShowMemberGroupData()
             lbResponseText.Text = POSBackOfficeReport.BackOfficeReport.GetLanguageText(dtLangData, 5, strLangColumnName, "ปรับปรุงข้อมูลเรียบร้อยแล้ว")
         Catch ex As Exception
-            lbResponseText.Text = ex.ToString
+            lbResponseText.Text = System.Web.HttpUtility.HtmlEncode(ex.Message)
         End Try
 
     End Sub

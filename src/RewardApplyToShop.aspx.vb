@@ -36,7 +36,7 @@ Partial Public Class RewardApplyToShop
 
             End If
         Catch ex As Exception
-
+            lbResponseText.Text = System.Web.HttpUtility.HtmlEncode(ex.Message)
         End Try
 
 
@@ -87,7 +87,7 @@ Partial Public Class RewardApplyToShop
                 ' The shared name selList makes the browser post ticked ids comma-joined, e.g.
                 ' "4,9".
                 sbHTML.Append("<td style=""text-align:center;""><input type=""checkbox"" name=""selList"" value=""" & dt.Rows(i).Item("productlevelid") & """" & strChecked & "></td>")
-                sbHTML.Append("<td>&nbsp;" & dt.Rows(i).Item("ProductLevelName") & "</td>")
+                sbHTML.Append("<td>&nbsp;" & System.Web.HttpUtility.HtmlEncode(Convert.ToString(dt.Rows(i).Item("ProductLevelName"))) & "</td>")
                 sbHTML.Append("</tr>")
             Next
         End If
@@ -109,8 +109,8 @@ Partial Public Class RewardApplyToShop
         Dim strSQL As String = ""
         strSQL = "SELECT pl.productlevelid,CONCAT(pl.productlevelcode,' : ',pl.productlevelname)AS productlevelname," & _
                  "rw.ShopID FROM productlevel pl LEFT JOIN rewardpointshoplink rw ON pl.ProductLevelID=rw.ShopID " & _
-                 "WHERE pl.deleted=0 AND rw.ShopID IS NULL " & _
-                 "AND rw.RewardSettingID=" & rewardId
+                 "AND rw.RewardSettingID=" & rewardId & _
+                 " WHERE pl.deleted=0 AND rw.ShopID IS NULL"
         Return objDB.List(strSQL, objCnn)
     End Function
 
@@ -137,12 +137,14 @@ Partial Public Class RewardApplyToShop
             Next
             shopid = String.Join(",", idList)
         End If
-        ' Delete first, then insert, so the saved list is exactly the posted ids. Ids not in
-        ' productlevel are skipped by INSERT ... SELECT. Values follow the table's column order:
-        ' reward id, then shop id.
-        strSQL = "DELETE FROM rewardpointshoplink WHERE RewardSettingID=" & rewardid & ";" & _
-                 "INSERT INTO rewardpointshoplink SELECT " & rewardid & ",productlevelid " & _
+        ' Delete first, then insert, so the saved list is exactly the posted ids, none leaving no
+        ' link. Ids not in productlevel are skipped by INSERT ... SELECT. Values follow the
+        ' table's column order: reward id, then shop id.
+        strSQL = "DELETE FROM rewardpointshoplink WHERE RewardSettingID=" & rewardid & ";"
+        If shopid <> "" Then
+            strSQL &= "INSERT INTO rewardpointshoplink SELECT " & rewardid & ",productlevelid " & _
                  "FROM productlevel WHERE productlevelid IN(" & shopid & ");"
+        End If
 
         objDB.sqlExecute(strSQL, objCnn)
 
@@ -169,17 +171,14 @@ Partial Public Class RewardApplyToShop
         Dim strArr As String = ""
         Try
             strArr = Request.Form("selList")
-            ' With nothing ticked the field is absent, and Nothing equals "" in VB, so the stored
-            ' links stay unchanged.
-            If (strArr <> "") Then
-                ApplyShopData(strArr, _rewardId)
-            End If
+            ' With nothing ticked the field is absent, and the stored links are all removed.
+            ApplyShopData(strArr, _rewardId)
             ' Page_Load skips the table on postback, so it is rebuilt here to show the saved
             ' state.
             ShowShopData()
             lbResponseText.Text = POSBackOfficeReport.BackOfficeReport.GetLanguageText(dtLangData, 3, strLangColumnName, "ปรับปรุงข้อมูลเรียบร้อยแล้ว")
         Catch ex As Exception
-            lbResponseText.Text = ex.ToString
+            lbResponseText.Text = System.Web.HttpUtility.HtmlEncode(ex.Message)
         End Try
 
     End Sub

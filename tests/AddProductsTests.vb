@@ -34,6 +34,12 @@ Public MustInherit Class AddProductsTests
         page = Browser.Click(page, "btnUpdate")
         Assert.Equal("1002,1004", Db.Column(ProductsOfSetting))
         Assert.Equal({"1002"}, page.Ticked("selList"))
+
+        ' Saving the group view again keeps the group that is only partly chosen as it is.
+        page = Browser.Open(PagePath)
+        Assert.Equal({"21"}, page.Ticked("selList"))
+        Browser.Click(page, "btnUpdate")
+        Assert.Equal("1002,1004", Db.Column(ProductsOfSetting))
     End Sub
 
     <Fact>

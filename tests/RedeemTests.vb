@@ -29,6 +29,8 @@ Public Class RedeemTests
         Assert.DoesNotContain("Cash back", page.ListText())
         Assert.Equal("00,10,11,11", Db.Column("SELECT CONCAT(Activated,Deleted) FROM redeempointsetting ORDER BY RedeemID"))
         Assert.Equal("1,3", Db.Column("SELECT RedeemID FROM redeempointsetting WHERE UpdateDate > '2021-01-01' ORDER BY 1"))
+
+        Assert.Equal(NotAnInteger("x"), Browser.Open("Redeem/RedeemManagement.aspx?op=2&RedeemId=x").Text("lbResultText"))
     End Sub
 
     Private Function OpenNewForm(name As String, type As String) As IDocument
@@ -79,6 +81,13 @@ Public Class RedeemTests
         Browser.Click(page, "btnUpdate")
 
         Assert.Equal("3 Cash back 2 - 90 300.00", Db.Column("SELECT CONCAT_WS(' ',RedeemTypeID,RedeemName,IFNULL(RedeemToDate,'-'),RedeemPoint,PerPaymentAmount) FROM redeempointsetting"))
+
+        ' A coupon offer whose voucher type was deleted since still opens for an update that keeps it.
+        Db.Exec("INSERT INTO redeempointsetting(RedeemID,RedeemTypeID,RedeemName,RedeemFromDate,CouponVoucherTypeID) VALUES (6,2,'Old coffee','2027-03-01',9)")
+        page = Browser.Open("Redeem/RedeemEdit.aspx?op=1&RedeemId=6")
+        Assert.Equal("9", page.QuerySelector(Of IHtmlSelectElement)("#ddlCouponVoucher").Value)
+        Browser.Click(page, "btnUpdate")
+        Assert.Equal("9", Db.Column("SELECT CouponVoucherTypeID FROM redeempointsetting WHERE RedeemID=6"))
     End Sub
 
     <Fact>
@@ -108,6 +117,7 @@ Public Class RedeemTests
         Dim page = Browser.Open("Redeem/RedeemApplyToShop.aspx?op=0&RedeemId=5")
         Assert.Equal("Shops taking part", page.Text("lblHeader"))
         Assert.Equal({"Save", "Done"}, page.QuerySelectorAll("input[type=submit]").Select(Function(b) b.GetAttribute("value")))
+        Assert.Equal(NotAnInteger("x"), Browser.Open("Redeem/RedeemApplyToShop.aspx?op=0&RedeemId=x").Text("lbResponseText"))
         TickSaveAndReplace("Redeem/RedeemApplyToShop.aspx?op=0&RedeemId=5", "SELECT ShopID FROM redeempointshoplink WHERE RedeemID=5 ORDER BY 1",
                            "SELECT UpdateDate FROM redeempointsetting")
     End Sub

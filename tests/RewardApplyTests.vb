@@ -12,8 +12,9 @@ Public Class RewardApplyTests
 
     <Fact>
     Public Sub SavesTheTickedMemberGroups()
-        Db.Exec("INSERT INTO membergroup VALUES (1,'Silver',0),(2,'Gold',0),(3,'Staff',0),(4,'Gone',1)")
+        Db.Exec("INSERT INTO membergroup VALUES (1,'Silver',0),(2,'Gold',0),(3,'Staff <A>',0),(4,'Gone',1)")
         Assert.DoesNotContain("Gone", Browser.Open("Reward/RewardApplyMember.aspx?op=0&rewardid=5").ListText())
+        Assert.Contains("Staff <A>", Browser.Open("Reward/RewardApplyMember.aspx?op=0&rewardid=5").ListText())
         TickSaveAndReplace("Reward/RewardApplyMember.aspx?op=0&rewardid=5", "SELECT MemberGroupID FROM rewardpointmembergroupsetting WHERE RewardSettingID=5 ORDER BY 1", Stamp)
     End Sub
 
