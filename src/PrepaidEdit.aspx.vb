@@ -288,7 +288,7 @@ Partial Class PrepaidEdit
     ''' </summary>
     Private Sub AddOrUpdateProductPrepaidSetting(ByVal productID As Integer)
         Dim validateMessage As String
-        Dim tempID As Integer = 0
+        Dim newProductID As Integer = 0
         Dim selectExpireDate As String
         Dim expireDate As Date
         Dim expireAfterDay As Integer
@@ -297,7 +297,7 @@ Partial Class PrepaidEdit
         Try
             If productID = 0 Then
                 validateMessage = ""
-                If Not (CheckPrepaidProductCode(Trim(txtPrepaidProductCode.Text), tempID, validateMessage)) Then
+                If Not (CheckPrepaidProductCode(Trim(txtPrepaidProductCode.Text), newProductID, validateMessage)) Then
                     lblPrepaidProductValidate.Text = validateMessage
                     Exit Sub
                 End If
@@ -348,13 +348,13 @@ Partial Class PrepaidEdit
 
             If productID = 0 Then
                 'ADD
-                If tempID <> 0 Then
-                    If Not AddProductPrepaidSetting(tempID, forSystemType, prepaidAmount, selectExpireDate, expireAfterDay, updatedDate) Then
+                If newProductID <> 0 Then
+                    If Not AddProductPrepaidSetting(newProductID, forSystemType, prepaidAmount, selectExpireDate, expireAfterDay, updatedDate) Then
                         ErrorMessage.InnerHtml = GetLanguageText(dtLangData, 19, strLangColumnName, "บันทึกข้อมูลไม่สำเร็จ")
                         Exit Sub
                     End If
                 End If
-                productID = tempID
+                productID = newProductID
             Else
                 'UPDATE
                 If Not UpdateProductPrepaidSetting(productID, prepaidAmount, selectExpireDate, expireAfterDay, updatedDate) Then

@@ -31,19 +31,19 @@ Partial Public Class RedeemEdit
         Dim endYear As Integer
 
 
-        Dim strDisplayStartYear As String = System.Configuration.ConfigurationManager.AppSettings("DisplayStartYear")
+        Dim strDisplayYear As String = System.Configuration.ConfigurationManager.AppSettings("DisplayStartYear")
 
-        If IsNumeric(strDisplayStartYear) Then
-            startFromYear = CInt(strDisplayStartYear)
+        If IsNumeric(strDisplayYear) Then
+            startFromYear = CInt(strDisplayYear)
         Else
             ' When the setting is missing or not numeric, 5 is used.
             startFromYear = 5
         End If
 
         ''Set Display End Year from Config file
-        strDisplayStartYear = System.Configuration.ConfigurationManager.AppSettings("DisplayEndYear")
-        If IsNumeric(strDisplayStartYear) Then
-            endYear = CInt(strDisplayStartYear)
+        strDisplayYear = System.Configuration.ConfigurationManager.AppSettings("DisplayEndYear")
+        If IsNumeric(strDisplayYear) Then
+            endYear = CInt(strDisplayYear)
         Else
             ' The end year comes from DisplayEndYear, read into the same string variable, and also
             ' falls back to 5.
@@ -227,7 +227,6 @@ Partial Public Class RedeemEdit
 
     Public Function GetVoucherDetail(ByVal couponId As Integer, ByVal op As Integer) As DataTable
         Dim strSQL As String = ""
-        Dim dtTemp As DataTable
 
         ' Only voucher types with typeid 4 or 5 and ReuseCoupon = 2 can be offered as redemption
         ' coupons.
@@ -242,25 +241,19 @@ Partial Public Class RedeemEdit
             strSQL = strSQL & " AND deleted=0 AND activated=1"
         End If
 
-        dtTemp = objDB.List(strSQL, objCnn)
-
-        Return dtTemp
+        Return objDB.List(strSQL, objCnn)
     End Function
 
     Public Function GetRedeemPointType() As DataTable
         Dim strSQL As String = ""
-        Dim dtTemp As DataTable
 
         strSQL = "SELECT RedeemTypeID,Description FROM redeempointtype"
-        dtTemp = objDB.List(strSQL, objCnn)
-
-        Return dtTemp
+        Return objDB.List(strSQL, objCnn)
 
     End Function
 
     Public Function GetRedeemPointSetting(ByVal redeemId As Integer) As DataTable
         Dim strSQL As String = ""
-        Dim dtTemp As DataTable
 
         strSQL = "SELECT ps.RedeemId,ps.RedeemTypeID,pt.Description AS RedeemTypeName,ps.RedeemName,ps.RedeemFromDate,ps.RedeemToDate,ps.RedeemPoint, " & vbCrLf & _
                     "ps.PerPaymentAmount,ps.Activated,ps.Description,ps.Updatedate,ps.InsertDate,ps.CouponVoucherTypeID " & vbCrLf & _
@@ -271,9 +264,7 @@ Partial Public Class RedeemEdit
             strSQL = strSQL & " AND ps.RedeemId=" & redeemId
         End If
 
-        dtTemp = objDB.List(strSQL, objCnn)
-
-        Return dtTemp
+        Return objDB.List(strSQL, objCnn)
 
     End Function
 
@@ -281,7 +272,7 @@ Partial Public Class RedeemEdit
                                                 ByVal endDate As String, ByVal activate As Integer, _
                                                 ByVal redeemPoint As Integer, ByVal perPaymentAmount As Decimal, ByVal couponId As Integer, _
                                                 ByVal redeemTypeId As Integer, ByVal description As String, ByVal inputBy As Integer) As Integer
-        Dim dtRedeeSetting As New DataTable
+        Dim dtMaxId As New DataTable
         Dim redeemId As Integer
         Dim strSQL As String = ""
 
@@ -290,11 +281,11 @@ Partial Public Class RedeemEdit
         redeemId = 1
 
         strSQL = "SELECT MAX(redeemid)AS maxId FROM redeempointsetting"
-        dtRedeeSetting = objDB.List(strSQL, objCnn)
+        dtMaxId = objDB.List(strSQL, objCnn)
 
-        If dtRedeeSetting.Rows.Count > 0 Then
-            If Not IsDBNull(dtRedeeSetting.Rows(0).Item("maxId")) Then
-                redeemId = dtRedeeSetting.Rows(0).Item("maxId") + 1
+        If dtMaxId.Rows.Count > 0 Then
+            If Not IsDBNull(dtMaxId.Rows(0).Item("maxId")) Then
+                redeemId = dtMaxId.Rows(0).Item("maxId") + 1
             Else
                 redeemId = 1
             End If
@@ -326,7 +317,6 @@ Partial Public Class RedeemEdit
                                                 ByVal redeemTypeId As Integer, ByVal description As String, ByVal inputBy As Integer) As Integer
 
         Dim strSQL As String = ""
-        Dim recordNum As Integer
 
         strSQL = "UPDATE redeempointsetting SET redeemname=@RedeemName,RedeemFromDate=" & startDate & ",RedeemToDate=" & endDate & _
                     ",Activated=" & activate & ",redeempoint=" & redeemPoint & ",PerPaymentAmount=" & perPaymentAmount & _
@@ -338,9 +328,7 @@ Partial Public Class RedeemEdit
         cmdUpdate.Parameters.AddWithValue("@Description", description.Replace("'", ""))
         ' This is the number of rows the UPDATE reported as affected. AddOrUpdateRedeemDetail does
         ' not read it.
-        recordNum = cmdUpdate.ExecuteNonQuery()
-
-        Return recordNum
+        Return cmdUpdate.ExecuteNonQuery()
 
     End Function
     Protected Sub btnSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSave.Click

@@ -75,7 +75,7 @@ Partial Public Class RewardEdit
                 ' rewardid.
                 If (Request.QueryString("op") IsNot Nothing) Then
                     Dim tblData As New DataTable
-                    Dim tblPoint As New DataTable
+                    Dim tblPayment As New DataTable
                     ' MinValue marks a NULL date from the row. The end-date dropdown is rebuilt
                     ' only when a real end date was loaded.
                     Dim dtStartPointTime As Date = Date.MinValue
@@ -87,8 +87,8 @@ Partial Public Class RewardEdit
                         If Not IsDBNull(tblData.Rows(0)("RewardName")) Then txtRewardName.Text = CStr(tblData.Rows(0)("RewardName"))
                         If Not IsDBNull(tblData.Rows(0)("StartPointTime")) Then dtStartPointTime = CDate(tblData.Rows(0)("StartPointTime"))
                         If Not IsDBNull(tblData.Rows(0)("EndPointTime")) Then dtEndPointTime = CDate(tblData.Rows(0)("EndPointTime"))
-                        Dim pointBsetOn As Integer = CInt(tblData.Rows(0)("PointBaseOn"))
-                        ddlRewardPointBaseOn.SelectedValue = pointBsetOn
+                        Dim pointBaseOn As Integer = CInt(tblData.Rows(0)("PointBaseOn"))
+                        ddlRewardPointBaseOn.SelectedValue = pointBaseOn
                         ' Amounts are shown with two decimals and thousands grouping, for example
                         ' 1250 becomes "1,250.00". On save, IsNumeric and CDec read that text back
                         ' under the current culture.
@@ -104,12 +104,12 @@ Partial Public Class RewardEdit
 
                         ' Base-on value 3 is the payment-type basis. Only in that case are the
                         ' per-payment-type rows loaded.
-                        If (pointBsetOn = 3) Then 'Get Data Payment Type
+                        If (pointBaseOn = 3) Then 'Get Data Payment Type
                             Dim payId As Integer = 0
-                            tblPoint = GetRewardPointPaymentSetting(rewardId)
-                            If (tblPoint.Rows.Count > 0) Then
-                                For i As Integer = 0 To tblPoint.Rows.Count - 1
-                                    payId = CInt(tblPoint.Rows(i)("PayTypeId"))
+                            tblPayment = GetRewardPointPaymentSetting(rewardId)
+                            If (tblPayment.Rows.Count > 0) Then
+                                For i As Integer = 0 To tblPayment.Rows.Count - 1
+                                    payId = CInt(tblPayment.Rows(i)("PayTypeId"))
                                     For index = 0 To cbkPaytype.Items.Count - 1
                                         ' Values are compared as numbers, so the checkbox value
                                         ' "3" matches a stored 3. Exit For stops after the first
@@ -132,7 +132,7 @@ Partial Public Class RewardEdit
                         ' With base-on 3, the payment-type row is shown and the service-charge and
                         ' bonus rows are hidden. Otherwise it is the reverse. This must stay in
                         ' step with ddlRewardPointBaseOn_SelectedIndexChanged.
-                        If (pointBsetOn = 3) Then
+                        If (pointBaseOn = 3) Then
                             row1.Attributes.Add("style", "") ' Payment type row
                             row2.Attributes.Add("style", "display:none;") ' Service charge row
                             row3.Attributes.Add("style", "display:none;") 'Bonus product row
@@ -259,17 +259,17 @@ Partial Public Class RewardEdit
 
     Public Function CreateRewardPointSetting(ByVal rewardName As String, ByVal startDate As String, ByVal endDate As String, ByVal activate As Integer, ByVal calculatePrice As Decimal, ByVal perPoint As Decimal, ByVal pointBaseOn As Integer, ByVal startPriceForCalculate As Decimal, ByVal isPointRoundUp As Integer, ByVal calculateIncludeServiceCharge As Integer, ByVal calculateIncludeBonusProduct As Integer, ByVal description As String, ByVal inputBy As Integer) As Integer
 
-        Dim tblAdsReports As New DataTable
+        Dim tblMaxId As New DataTable
         Dim strSql As String = ""
         Dim maxId As Integer = 1
 
         ' The new RewardSettingID is one above the current highest. For example, a maximum of 7
         ' gives 8. An empty table returns NULL here, which gives 1.
         strSql = "SELECT MAX(RewardSettingID)AS maxId FROM rewardpointsetting"
-        tblAdsReports = objDB.List(strSql, objCnn)
-        If (tblAdsReports.Rows.Count > 0) Then
-            If Not IsDBNull(tblAdsReports.Rows(0)("maxId")) Then
-                maxId = tblAdsReports.Rows(0)("maxId") + 1
+        tblMaxId = objDB.List(strSql, objCnn)
+        If (tblMaxId.Rows.Count > 0) Then
+            If Not IsDBNull(tblMaxId.Rows(0)("maxId")) Then
+                maxId = tblMaxId.Rows(0)("maxId") + 1
             Else
                 maxId = 1
             End If
