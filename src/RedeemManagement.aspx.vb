@@ -26,12 +26,12 @@ Public Class RedeemManagement
                 SetTextInLabel()
                 If Not Request.QueryString("op") Is Nothing Then
                     Dim actionID As Integer = CInt(Request.QueryString("op"))
-                    Dim REDEEMID As Integer = CInt(Request.QueryString("RedeemId"))
+                    Dim redeemId As Integer = CInt(Request.QueryString("RedeemId"))
                     Dim activated As Integer = CInt(Request.QueryString("status"))
                     If actionID = 1 Then
-                        Me.SetStatusRedeemPointSetting(REDEEMID, activated)
+                        Me.SetStatusRedeemPointSetting(redeemId, activated)
                     ElseIf actionID = 2 Then
-                        Me.DeleteRedeempointsetting(REDEEMID)
+                        Me.DeleteRedeempointsetting(redeemId)
                     End If
                 End If
                 Me.ShowReport()
@@ -64,7 +64,7 @@ Public Class RedeemManagement
         dtRedPointSetting = GetRedeemPointSetting()
         dtVoucherDetail = GetVoucherDetail()
         If dtRedPointSetting.Rows.Count > 0 Then
-            Dim statusName As String
+            Dim strText As String
             Dim i As Integer
             For i = 0 To dtRedPointSetting.Rows.Count - 1
                 strOutput.Append("<tr>")
@@ -78,18 +78,18 @@ Public Class RedeemManagement
                 strOutput.Append("</td>")
 
                 If dtRedPointSetting.Rows(i)("Activated") = 1 Then
-                    statusName = GetLanguageText(dtLangData, 9, strLangColumnName, "ปิดการใช้งาน")
-                    strOutput.Append("<td style=" & Chr(34) & "text-align:center;" & Chr(34) & "><a href=" & Chr(34) & "../Redeem/RedeemManagement.aspx?op=1&status=0&RedeemId=" & dtRedPointSetting.Rows(i)("RedeemId") & Chr(34) & ">" & statusName & "</a></td>")
+                    strText = GetLanguageText(dtLangData, 9, strLangColumnName, "ปิดการใช้งาน")
+                    strOutput.Append("<td style=" & Chr(34) & "text-align:center;" & Chr(34) & "><a href=" & Chr(34) & "../Redeem/RedeemManagement.aspx?op=1&status=0&RedeemId=" & dtRedPointSetting.Rows(i)("RedeemId") & Chr(34) & ">" & strText & "</a></td>")
                 Else
-                    statusName = GetLanguageText(dtLangData, 10, strLangColumnName, "เปิดการใช้งาน")
-                    strOutput.Append("<td style=" & Chr(34) & "text-align:center;" & Chr(34) & "><a href=" & Chr(34) & "../Redeem/RedeemManagement.aspx?op=1&status=1&RedeemId=" & dtRedPointSetting.Rows(i)("RedeemId") & Chr(34) & ">" & statusName & "</a></td>")
+                    strText = GetLanguageText(dtLangData, 10, strLangColumnName, "เปิดการใช้งาน")
+                    strOutput.Append("<td style=" & Chr(34) & "text-align:center;" & Chr(34) & "><a href=" & Chr(34) & "../Redeem/RedeemManagement.aspx?op=1&status=1&RedeemId=" & dtRedPointSetting.Rows(i)("RedeemId") & Chr(34) & ">" & strText & "</a></td>")
                 End If
                 strOutput.Append("<td>" & System.Web.HttpUtility.HtmlEncode(Convert.ToString(dtRedPointSetting.Rows(i)("RedeemName"))) & "</td>")
                 strOutput.Append("<td>" & System.Web.HttpUtility.HtmlEncode(Convert.ToString(dtRedPointSetting.Rows(i)("RedeemTypeName"))) & "</td>")
                 Select Case dtRedPointSetting.Rows(i)("RedeemTypeID")
                     Case 1 'SELECT PRODUCT
-                        statusName = GetLanguageText(dtLangData, 11, strLangColumnName, "กำหนดสินค้า")
-                        strOutput.Append("<td style=" & Chr(34) & "text-align:center;" & Chr(34) & "><a title=" & Chr(34) & "ApplyProducts" & Chr(34) & "  href=" & Chr(34) & "../Redeem/RedeemAddProducts.aspx?RedeemId=" & dtRedPointSetting.Rows(i)("RedeemId") & Chr(34) & ">" & statusName & "</a></td>")
+                        strText = GetLanguageText(dtLangData, 11, strLangColumnName, "กำหนดสินค้า")
+                        strOutput.Append("<td style=" & Chr(34) & "text-align:center;" & Chr(34) & "><a title=" & Chr(34) & "ApplyProducts" & Chr(34) & "  href=" & Chr(34) & "../Redeem/RedeemAddProducts.aspx?RedeemId=" & dtRedPointSetting.Rows(i)("RedeemId") & Chr(34) & ">" & strText & "</a></td>")
                     Case 2
                         strFilterCondition = "VoucherTypeId=" & dtRedPointSetting.Rows(i)("CouponVoucherTypeID")
                         Dim drVoucherDetail() As DataRow
@@ -108,11 +108,11 @@ Public Class RedeemManagement
 
                 End Select
 
-                statusName = GetLanguageText(dtLangData, 12, strLangColumnName, "กำหนดสาขา")
-                strOutput.Append("<td style=" & Chr(34) & "text-align:center;" & Chr(34) & "><a title=" & Chr(34) & "ApplyToShop" & Chr(34) & "  href=" & Chr(34) & "../Redeem/RedeemApplyToShop.aspx?op=0&RedeemId=" & dtRedPointSetting.Rows(i)("RedeemId") & Chr(34) & ">" & statusName & "</a></td>")
+                strText = GetLanguageText(dtLangData, 12, strLangColumnName, "กำหนดสาขา")
+                strOutput.Append("<td style=" & Chr(34) & "text-align:center;" & Chr(34) & "><a title=" & Chr(34) & "ApplyToShop" & Chr(34) & "  href=" & Chr(34) & "../Redeem/RedeemApplyToShop.aspx?op=0&RedeemId=" & dtRedPointSetting.Rows(i)("RedeemId") & Chr(34) & ">" & strText & "</a></td>")
                 strOutput.Append("<td style=" & Chr(34) & "text-align:center;" & Chr(34) & "><a title=" & Chr(34) & "Edit" & Chr(34) & "  href=" & Chr(34) & "../Redeem/RedeemEdit.aspx?op=1&RedeemId=" & dtRedPointSetting.Rows(i)("RedeemId") & Chr(34) & "><img src=""../images/BackOffice/edit.png""></a></td>")
-                statusName = GetLanguageText(dtLangData, 13, strLangColumnName, "คุณต้องการลบข้อมูลใช่หรือไม่")
-                strOutput.Append("<td  style=" & Chr(34) & "text-align:center;" & Chr(34) & "><a title=" & Chr(34) & "Delete" & Chr(34) & " onClick=" & Chr(34) & "javascript:return confirm('" & statusName & "  RedeemName : " & System.Web.HttpUtility.HtmlEncode(System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(dtRedPointSetting.Rows(i)("RedeemName")))) & "?')" & Chr(34) & " href=" & Chr(34) & "../Redeem/RedeemManagement.aspx?op=2&RedeemId=" & dtRedPointSetting.Rows(i)("RedeemId") & Chr(34) & "><img src=""../images/BackOffice/delete.png""></a></td>")
+                strText = GetLanguageText(dtLangData, 13, strLangColumnName, "คุณต้องการลบข้อมูลใช่หรือไม่")
+                strOutput.Append("<td  style=" & Chr(34) & "text-align:center;" & Chr(34) & "><a title=" & Chr(34) & "Delete" & Chr(34) & " onClick=" & Chr(34) & "javascript:return confirm('" & strText & "  RedeemName : " & System.Web.HttpUtility.HtmlEncode(System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(dtRedPointSetting.Rows(i)("RedeemName")))) & "?')" & Chr(34) & " href=" & Chr(34) & "../Redeem/RedeemManagement.aspx?op=2&RedeemId=" & dtRedPointSetting.Rows(i)("RedeemId") & Chr(34) & "><img src=""../images/BackOffice/delete.png""></a></td>")
                 strOutput.Append("</tr>")
             Next
         End If

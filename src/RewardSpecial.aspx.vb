@@ -96,7 +96,6 @@ Public Class RewardSpecial
 
                 If op = 1 Then
                     Dim dt As New System.Data.DataTable
-                    Dim dtresult As New System.Data.DataTable
                     Dim fromDate As New DateTime
                     Dim toDate As New DateTime
 
@@ -121,7 +120,7 @@ Public Class RewardSpecial
 
                             date_startdate.InnerHtml = CLRUtility.Utilitys.ShowDropDownListDate("date_startdate", "", langId, fromDate.Day, fromDate.Month, fromDate.Year, startYear, numYear, True, True, True, True)
 
-                            If toDate <> #12:00:00 AM# Then
+                            If toDate <> Date.MinValue Then
                                 date_enddate.InnerHtml = CLRUtility.Utilitys.ShowDropDownListDate("date_enddate", "", langId, toDate.Day, toDate.Month, toDate.Year, startYear, numYear, True, True, True, True)
                             End If
 
@@ -140,7 +139,7 @@ Public Class RewardSpecial
                         Else
                             rdoSpecialDay2.Checked = True
                             date_startdate.InnerHtml = CLRUtility.Utilitys.ShowDropDownListDate("date_startdate", "", langId, fromDate.Day, fromDate.Month, fromDate.Year, startYear, numYear, True, True, True, True)
-                            If toDate <> #12:00:00 AM# Then
+                            If toDate <> Date.MinValue Then
                                 date_enddate.InnerHtml = CLRUtility.Utilitys.ShowDropDownListDate("date_enddate", "", langId, toDate.Day, toDate.Month, toDate.Year, startYear, numYear, True, True, True, True)
                             End If
                             rdoIsInMonthOfBirthDay.SelectedValue = dt.Rows(0).Item("IsInMonthOfBirthDay")
@@ -292,8 +291,8 @@ Public Class RewardSpecial
         Dim fromDate As New DateTime
         Dim toDate As New DateTime
 
-        fromDate = #12:00:00 AM#
-        toDate = #12:00:00 AM#
+        fromDate = Date.MinValue
+        toDate = Date.MinValue
 
         dt = Me.GetRewardPointSpecial(rewardId, specialRewardId)
 
@@ -306,48 +305,48 @@ Public Class RewardSpecial
                 If Not IsDBNull(dt.Rows(index).Item("FromDate")) Then
                     fromDate = CType(dt.Rows(index).Item("FromDate"), DateTime)
                 Else
-                    fromDate = #12:00:00 AM#
+                    fromDate = Date.MinValue
                 End If
 
                 If Not IsDBNull(dt.Rows(index).Item("ToDate")) Then
                     toDate = CType(dt.Rows(index).Item("ToDate"), DateTime)
                 Else
-                    toDate = #12:00:00 AM#
+                    toDate = Date.MinValue
                 End If
 
-                Dim userName As String
+                Dim strText As String
                 content.Append("<td style=""text-align:center;"">")
                 If dt.Rows(index).Item("ForMemberBirthday") = 1 Then
-                    userName = GetLanguageText(dtLangData, 27, strLangColumnName, "ช่วงวันเกิด")
+                    strText = GetLanguageText(dtLangData, 27, strLangColumnName, "ช่วงวันเกิด")
                 Else
-                    userName = GetLanguageText(dtLangData, 28, strLangColumnName, "ช่วงวันพิเศษ/วันหยุดนักขัตฤกษ์")
+                    strText = GetLanguageText(dtLangData, 28, strLangColumnName, "ช่วงวันพิเศษ/วันหยุดนักขัตฤกษ์")
                 End If
-                content.Append(userName)
+                content.Append(strText)
                 content.Append("</td>")
-                If fromDate = #12:00:00 AM# Then
+                If fromDate = Date.MinValue Then
                     content.Append("<td style=""text-align:center;"">-</td>")
                 Else
                     content.Append("<td style=""text-align:center;"">" & fromDate.ToString("dd /MM/ yyyy") & "</td>")
                 End If
-                If toDate = #12:00:00 AM# Then
+                If toDate = Date.MinValue Then
                     content.Append("<td style=""text-align:center;"">-</td>")
                 Else
                     content.Append("<td style=""text-align:center;"">" & toDate.ToString("dd /MM/ yyyy") & "</td>")
                 End If
                 content.Append("<td style=""text-align:center;"">")
                 If dt.Rows(index).Item("IsInMonthOfBirthDay") = 0 Then
-                    userName = GetLanguageText(dtLangData, 29, strLangColumnName, "ตรงวัน")
+                    strText = GetLanguageText(dtLangData, 29, strLangColumnName, "ตรงวัน")
                 Else
-                    userName = GetLanguageText(dtLangData, 30, strLangColumnName, "ตรงเดือน")
+                    strText = GetLanguageText(dtLangData, 30, strLangColumnName, "ตรงเดือน")
                 End If
-                content.Append(userName)
+                content.Append(strText)
                 content.Append("</td>")
                 content.Append("<td style=""text-align:center;"">" & Format(dt.Rows(index).Item("DayBeforeBirthDay"), "#,##0") & "</td>")
                 content.Append("<td style=""text-align:center;"">" & Format(dt.Rows(index).Item("DayAfterBirthDay"), "#,##0") & "</td>")
                 content.Append("<td style=""text-align:center;"">" & Format(dt.Rows(index).Item("CalculatePrice"), "#,##0") & " / " & Format(dt.Rows(index).Item("PerPoint"), "#,##0") & " Point</td>")
                 content.Append("<td style=""text-align:center;"">" & "<a title=""Edit""  href=""../Reward/RewardSpecial.aspx?op=1&rewardid=" & dt.Rows(index).Item("RewardSettingID") & "&specialrewardid=" & dt.Rows(index).Item("SpecialSettingID") & """><img src=""../images/BackOffice/edit.png""></a></td>")
-                userName = GetLanguageText(dtLangData, 31, strLangColumnName, "คุณต้องการลบข้อมูลใช่หรือไม่")
-                content.Append("<td  style=""text-align:center;""><a title=""Delete"" onClick=""javascript:return confirm('" & userName & "')"" href=""../Reward/RewardSpecial.aspx?op=2&rewardid=" & dt.Rows(index).Item("RewardSettingID") & "&specialrewardid=" & dt.Rows(index).Item("SpecialSettingID") & """><img src=""../images/BackOffice/delete.png""></a></td>")
+                strText = GetLanguageText(dtLangData, 31, strLangColumnName, "คุณต้องการลบข้อมูลใช่หรือไม่")
+                content.Append("<td  style=""text-align:center;""><a title=""Delete"" onClick=""javascript:return confirm('" & strText & "')"" href=""../Reward/RewardSpecial.aspx?op=2&rewardid=" & dt.Rows(index).Item("RewardSettingID") & "&specialrewardid=" & dt.Rows(index).Item("SpecialSettingID") & """><img src=""../images/BackOffice/delete.png""></a></td>")
                 content.Append("</tr>")
 
             Next
@@ -376,7 +375,7 @@ Public Class RewardSpecial
             Dim cFromDate As String
             Dim cToDate As String
 
-            toDate = #12:00:00 AM#
+            toDate = Date.MinValue
 
             If Me.rdoSpecialDay1.Checked Then
 
@@ -394,7 +393,7 @@ Public Class RewardSpecial
                 forMemberBirthDay = 0
                 cFromDate = CLRUtility.Utilitys.FormatDate(FromDate)
 
-                If toDate = #12:00:00 AM# Then
+                If toDate = Date.MinValue Then
                     cToDate = "NULL"
                 Else
                     cToDate = CLRUtility.Utilitys.FormatDate(toDate)
