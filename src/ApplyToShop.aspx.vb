@@ -49,13 +49,13 @@ Partial Class RedeemApplyToShop
     End Sub
 
     Public Sub ShowShopData()
-        Dim dt As New DataTable, dt1 As New DataTable
+        Dim dt As New DataTable, dtApply As New DataTable
         Dim htmlData As New Text.StringBuilder
         Dim checkStatus As String = ""
         Dim filterCon As String = ""
 
         dt = GetShopData()
-        dt1 = GetShopApply(_RedeemId)
+        dtApply = GetShopApply(_RedeemId)
 
         htmlData.Append("<table class=""blue"" style=""width:50%;"">")
         Dim Lang_chk As String = POSBackOfficeReport.BackOfficeReport.GetLanguageText(dtLangData, 3, strLangColumnName, "เลือก")
@@ -64,7 +64,7 @@ Partial Class RedeemApplyToShop
         If dt.Rows.Count > 0 Then
             For i As Integer = 0 To dt.Rows.Count - 1
                 filterCon = "productlevelid=" & dt.Rows(i).Item("productlevelid")
-                Dim result() As DataRow = dt1.Select(filterCon)
+                Dim result() As DataRow = dtApply.Select(filterCon)
 
                 ' An empty match array has an upper bound of -1, so any match marks the shop as
                 ' already linked.
@@ -93,23 +93,23 @@ Partial Class RedeemApplyToShop
         Return objDB.List(strsql, objCnn)
     End Function
 
-    Public Function GetShopNotApply(ByVal rewardId As Integer) As DataTable
+    Public Function GetShopNotApply(ByVal redeemId As Integer) As DataTable
         Dim strsql As String = ""
 
         strsql = "SELECT pl.productlevelid,CONCAT(pl.productlevelcode,' : ',pl.productlevelname)AS productlevelname,rw.ShopID " & _
-                 "FROM productlevel pl LEFT JOIN redeempointshoplink rw ON pl.ProductLevelID=rw.ShopID AND rw.RedeemId=" & rewardId & _
+                 "FROM productlevel pl LEFT JOIN redeempointshoplink rw ON pl.ProductLevelID=rw.ShopID AND rw.RedeemId=" & redeemId & _
                  " WHERE pl.deleted=0 AND rw.ShopID IS NULL"
 
         Return objDB.List(strsql, objCnn)
     End Function
 
-    Public Function GetShopApply(ByVal rewardId As Integer) As DataTable
+    Public Function GetShopApply(ByVal redeemId As Integer) As DataTable
         Dim strsql As String = ""
 
         ' Only shops linked to this offer are returned.
         strsql = "SELECT pl.productlevelid,CONCAT(pl.productlevelcode,' : ',pl.productlevelname)AS productlevelname,rw.ShopID " & _
                  "FROM productlevel pl LEFT JOIN redeempointshoplink rw ON pl.ProductLevelID=rw.ShopID " & _
-                 "WHERE pl.deleted=0 AND rw.ShopID IS NOT NULL AND rw.RedeemId=" & rewardId
+                 "WHERE pl.deleted=0 AND rw.ShopID IS NOT NULL AND rw.RedeemId=" & redeemId
 
         Return objDB.List(strsql, objCnn)
     End Function

@@ -45,7 +45,7 @@ Partial Public Class RedeemAddProducts
         Try
             ' A new connection is taken on every request; all queries on the page run through
             ' objCnn.
-            objCnn = CType(objDB.EstablishConnection(), MySql.Data.MySqlClient.MySqlConnection)
+            objCnn = objDB.EstablishConnection()
 
             If Request.QueryString("RedeemId") IsNot Nothing Then
                 RedeemId = Request.QueryString("RedeemId")
@@ -318,21 +318,16 @@ Partial Public Class RedeemAddProducts
 
     Function CheckSelectProductGroup(ByVal RedeemId As Integer) As DataTable
         Dim strSql As String = ""
-        Dim dt As New DataTable
-        strSql = ""
         strSql = "SELECT g.ProductGroupID, g.ProductGroupCode,g.ProductGroupName FROM productgroup g " & _
                   " INNER JOIN productdept d ON g.ProductGroupID=d.ProductGroupID" & _
                   " INNER JOIN products p ON d.ProductDeptID=p.ProductDeptID" & _
                   " INNER JOIN redeempointproduct rw ON p.productid=rw.ProductID" & _
                   " WHERE p.Deleted = 0 And RedeemId=" & RedeemId & _
                   " GROUP BY g.ProductGroupID, g.ProductGroupCode,g.ProductGroupName"
-        dt = objDB.List(strSql, objCnn)
-        Return dt
+        Return objDB.List(strSql, objCnn)
     End Function
     Function CheckSelectProductDept(ByVal groupId As Integer, ByVal RedeemId As Integer) As DataTable
         Dim strSql As String = ""
-        Dim dt As New DataTable
-        strSql = ""
         strSql = "SELECT d.ProductDeptID,d.ProductDeptCode,d.ProductDeptName FROM productgroup g " & _
                   " INNER JOIN productdept d ON g.ProductGroupID=d.ProductGroupID" & _
                   " INNER JOIN products p ON d.ProductDeptID=p.ProductDeptID" & _
@@ -344,13 +339,10 @@ Partial Public Class RedeemAddProducts
             strSql = strSql & "  AND g.productgroupid=" & groupId & " "
         End If
         strSql = strSql & " GROUP BY d.ProductDeptID,d.ProductDeptCode,d.ProductDeptName"
-        dt = objDB.List(strSql, objCnn)
-        Return dt
+        Return objDB.List(strSql, objCnn)
     End Function
     Function CheckSelectProduct(ByVal deptId As Integer, ByVal RedeemId As Integer) As DataTable
         Dim strSql As String = ""
-        Dim dt As New DataTable
-        strSql = ""
         strSql = "SELECT p.ProductID,p.ProductCode,p.ProductName FROM productgroup g " & _
                   " INNER JOIN productdept d ON g.ProductGroupID=d.ProductGroupID" & _
                   " INNER JOIN products p ON d.ProductDeptID=p.ProductDeptID" & _
@@ -360,24 +352,18 @@ Partial Public Class RedeemAddProducts
             strSql = strSql & "  AND d.productdeptid=" & deptId
         End If
         strSql = strSql & " GROUP BY p.ProductID,p.ProductCode,p.ProductName"
-        dt = objDB.List(strSql, objCnn)
-        Return dt
+        Return objDB.List(strSql, objCnn)
     End Function
 
     Function GetProductGroup(ByVal shopId As Integer) As DataTable
         Dim strSql As String = ""
-        Dim dt As New DataTable
-        strSql = ""
         strSql = "SELECT productgroupid,productgroupcode,productgroupname  " & _
                  " FROM productgroup WHERE deleted=0 AND ProductLevelId=" & shopId & _
                  " ORDER BY  productgroupcode,productgroupname"
-        dt = objDB.List(strSql, objCnn)
-        Return dt
+        Return objDB.List(strSql, objCnn)
     End Function
     Function GetProductDept(ByVal groupId As Integer) As DataTable
         Dim strSql As String = ""
-        Dim dt As New DataTable
-        strSql = ""
         strSql = "SELECT productdeptid,productdeptcode,productdeptname" & _
                  " FROM productdept WHERE deleted=0"
         ' With groupId 0 or less, every non-deleted department is listed, whatever its group or
@@ -386,30 +372,23 @@ Partial Public Class RedeemAddProducts
             strSql = strSql & " AND  productgroupid=" & groupId
         End If
         strSql = strSql & " ORDER BY productdeptcode,productdeptname"
-        dt = objDB.List(strSql, objCnn)
-        Return dt
+        Return objDB.List(strSql, objCnn)
     End Function
     Function GetProduct(ByVal deptId As Integer) As DataTable
         Dim strSql As String = ""
-        Dim dt As New DataTable
-        strSql = ""
         strSql = "SELECT productid,productcode,productname" & _
                  " FROM products WHERE deleted=0"
         If deptId > 0 Then
             strSql = strSql & " AND  productdeptid=" & deptId
         End If
         strSql = strSql & " ORDER BY productcode,productname"
-        dt = objDB.List(strSql, objCnn)
-        Return dt
+        Return objDB.List(strSql, objCnn)
     End Function
     Function GetShopInfo() As DataTable
         Dim strSql As String = ""
-        Dim dt As New DataTable
-        strSql = ""
         strSql = "SELECT productlevelid,CONCAT(productlevelcode,' : ',productlevelname)AS productlevelname " & _
                  " FROM productlevel WHERE mastershop<>0 OR(mastershop=0 AND mastershoplink=0)"
-        dt = objDB.List(strSql, objCnn)
-        Return dt
+        Return objDB.List(strSql, objCnn)
     End Function
 
     ''' <summary>
@@ -449,8 +428,8 @@ Partial Public Class RedeemAddProducts
 
     Protected Sub btnUpdate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnUpdate.Click
         Dim str As String = ""
-        Dim getData As String = ""
-        Dim operation As Integer
+        Dim strList As String = ""
+        Dim viewPage As Integer
         Dim j As Integer
         Dim k As Integer
         Dim l As Integer
@@ -459,9 +438,9 @@ Partial Public Class RedeemAddProducts
 
         ' The table is redrawn in the view that was saved (hdViewPage 1 to 3), which a change of
         ' shop or group may have switched from the op of the query string (0 to 2).
-        operation = Val(hdViewPage.Value) - 1
+        viewPage = Val(hdViewPage.Value) - 1
 
-        getData = GetIdList(Request.Form("selList"))
+        strList = GetIdList(Request.Form("selList"))
 
         ' With nothing ticked, the delete still runs, so saving with every box unticked removes
         ' the offer's products in the scope shown.
@@ -486,7 +465,7 @@ Partial Public Class RedeemAddProducts
                     Case ("2")
                         ' -1 is the value of the placeholder at index 0 of the list, meaning no
                         ' group chosen.
-                        If CType(ddlProductGroup.SelectedValue, Double) <> -1 Then
+                        If ddlProductGroup.SelectedValue <> -1 Then
                             str = str & " AND g.ProductGroupID=" & ddlProductGroup.SelectedValue & ")"
                         Else
 
@@ -504,7 +483,7 @@ Partial Public Class RedeemAddProducts
 
                     Case ("3")
 
-                        If CType(ddlProductGroup.SelectedValue, Double) <> -1 Then
+                        If ddlProductGroup.SelectedValue <> -1 Then
                             str = str & " AND g.ProductGroupID=" & ddlProductGroup.SelectedValue & " "
                         Else
 
@@ -517,7 +496,7 @@ Partial Public Class RedeemAddProducts
                             str = str & " AND g.ProductGroupID IN(" & Mid(str_group, 2) & ")"
                         End If
 
-                        If CType(ddlProductDept.SelectedValue, Double) <> -1 Then
+                        If ddlProductDept.SelectedValue <> -1 Then
                             str = str & " AND d.ProductDeptID=" & ddlProductDept.SelectedValue & ""
                         Else
 
@@ -540,7 +519,7 @@ Partial Public Class RedeemAddProducts
                         ' View 1 (product groups) leaves out the ticked groups, so the delete covers
                         ' every product of this offer in the selected shop under an unticked group,
                         ' and a ticked group keeps the products it has.
-                        If getData <> "" Then str = str & " AND g.ProductGroupID NOT IN(" & getData & ")"
+                        If strList <> "" Then str = str & " AND g.ProductGroupID NOT IN(" & strList & ")"
                         str = str & ")"
 
                 End Select
@@ -548,7 +527,7 @@ Partial Public Class RedeemAddProducts
                 ' duplicating rows left in this scope by earlier saves.
                 objDB.sqlExecute(str, objCnn)
                 '-----Insert-----
-                If getData <> "" Then
+                If strList <> "" Then
                     str = "INSERT INTO redeempointproduct(RedeemId,ProductID)"
                     str = str & "Select " & RedeemId & ", " & _
                         "p.ProductID FROM productgroup g " & _
@@ -565,16 +544,16 @@ Partial Public Class RedeemAddProducts
 
                             ' Only a ticked group that holds none of the offer's products takes
                             ' all of them.
-                            str = str & " AND g.ProductGroupID in(" & getData & ")"
+                            str = str & " AND g.ProductGroupID in(" & strList & ")"
                             str = str & " AND g.ProductGroupID NOT IN(SELECT d2.ProductGroupID FROM productdept d2" & _
                                 " INNER JOIN products p2 ON d2.ProductDeptID=p2.ProductDeptID" & _
                                 " INNER JOIN redeempointproduct rp ON p2.ProductID=rp.ProductID" & _
                                 " WHERE p2.Deleted=0 AND rp.RedeemId=" & RedeemId & ")"
                         Case ("2")
-                            str = str & "  AND d.ProductDeptID in(" & getData & ")"
+                            str = str & "  AND d.ProductDeptID in(" & strList & ")"
 
                         Case ("3")
-                            str = str & "  AND p.productid in(" & getData & ")"
+                            str = str & "  AND p.productid in(" & strList & ")"
 
                     End Select
 
@@ -589,10 +568,10 @@ Partial Public Class RedeemAddProducts
                         " Where RedeemID = " & RedeemId
                 objDB.sqlExecute(str, objCnn)
 
-                ' operation is numbered like op, one below hdViewPage: 0 shows groups (view 1), 1
+                ' viewPage is numbered like op, one below hdViewPage: 0 shows groups (view 1), 1
                 ' departments (view 2), 2 products (view 3). The table is rebuilt so the check marks
                 ' show the saved state.
-                Select Case operation
+                Select Case viewPage
                     Case 0
                         ShowProductGroup(CInt(ddlShopInfo.SelectedValue), RedeemId)
                     Case 1
@@ -617,16 +596,16 @@ Partial Public Class RedeemAddProducts
 
     Protected Sub LbtnDeleteProd_Click(ByVal sender As Object, ByVal e As EventArgs) Handles LbtnDeleteProd.Click
         Dim str As String = ""
-        Dim getData As String = ""
-        Dim operation As Integer
+        Dim strList As String = ""
+        Dim viewPage As Integer
 
         ' The table is redrawn in the view that was saved (hdViewPage 1 to 3), which a change of
         ' shop or group may have switched from the op of the query string (0 to 2).
-        operation = Val(hdViewPage.Value) - 1
+        viewPage = Val(hdViewPage.Value) - 1
 
-        getData = GetIdList(Request.Form("selList"))
+        strList = GetIdList(Request.Form("selList"))
 
-        If getData <> "" Then
+        If strList <> "" Then
             Try
                 '-----Delete-----
                 str = "DELETE FROM redeempointproduct WHERE RedeemId=" & RedeemId & _
@@ -642,11 +621,11 @@ Partial Public Class RedeemAddProducts
 
                     Case ("1")
 
-                        str = str & " AND g.ProductGroupID in(" & getData & ")"
+                        str = str & " AND g.ProductGroupID in(" & strList & ")"
                     Case ("2")
-                        str = str & "  AND d.ProductDeptID in(" & getData & ")"
+                        str = str & "  AND d.ProductDeptID in(" & strList & ")"
                     Case ("3")
-                        str = str & "  AND p.productid in(" & getData & ")"
+                        str = str & "  AND p.productid in(" & strList & ")"
                 End Select
 
                 ' Closes the ProductID IN( subquery opened in the first part of the statement.
@@ -657,7 +636,7 @@ Partial Public Class RedeemAddProducts
                         FormatDateTimeForMySQL(GetServerCurrentDateTime(objDB, objCnn)) & _
                         " Where RedeemID = " & RedeemId
                 objDB.sqlExecute(str, objCnn)
-                Select Case operation
+                Select Case viewPage
                     Case 0
                         ShowProductGroup(CInt(ddlShopInfo.SelectedValue), RedeemId)
                     Case 1

@@ -427,9 +427,9 @@ Partial Class RewardAddProducts
                         strsql += " AND g.ProductGroupID=" & ddlProductGroup.SelectedValue & ")"
                     Else
                         For i = 0 To ddlProductGroup.Items.Count - 1
-                            strDeptList += "," + ddlProductGroup.Items(i).Value
+                            strGroupList += "," + ddlProductGroup.Items(i).Value
                         Next
-                        strsql += " AND g.ProductGroupID IN(" & Mid(strDeptList, 2) & "))"
+                        strsql += " AND g.ProductGroupID IN(" & Mid(strGroupList, 2) & "))"
                     End If
                 Case 3
                     If ddlProductGroup.SelectedValue <> -1 Then

@@ -111,24 +111,24 @@ Partial Public Class RewardApplyMember
         Return objDB.List(strSQL, objCnn)
     End Function
 
-    Public Function ApplyMemberGroupData(ByVal shopid As String, ByVal rewardid As Integer) As Boolean
+    Public Function ApplyMemberGroupData(ByVal groupIds As String, ByVal rewardid As Integer) As Boolean
         Dim strSQL As String = ""
-        If shopid IsNot Nothing Then
+        If groupIds IsNot Nothing Then
             Dim idList As New List(Of String)
             ' Pieces that are not integers are dropped, e.g. "3, 7,x" becomes "3,7".
-            For Each strId As String In shopid.Split(","c)
+            For Each strId As String In groupIds.Split(","c)
                 Dim intId As Integer
                 If Integer.TryParse(strId.Trim(), intId) Then idList.Add(intId.ToString())
             Next
-            shopid = String.Join(",", idList)
+            groupIds = String.Join(",", idList)
         End If
         ' Delete runs first so the new list replaces the old one without duplicates; an empty list
         ' leaves no group. Ids with no membergroup row are skipped by INSERT ... SELECT. With no
         ' column list, the values follow the table's column order: reward id, then group id.
         strSQL = "DELETE FROM rewardpointmembergroupsetting WHERE RewardSettingID=" & rewardid & ";"
-        If shopid <> "" Then
+        If groupIds <> "" Then
             strSQL &= "INSERT INTO rewardpointmembergroupsetting SELECT " & rewardid & ",membergroupid " & _
-                 "FROM membergroup WHERE membergroupid IN(" & shopid & ");"
+                 "FROM membergroup WHERE membergroupid IN(" & groupIds & ");"
         End If
         objDB.sqlExecute(strSQL, objCnn)
 
